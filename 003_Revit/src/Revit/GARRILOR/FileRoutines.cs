@@ -1,0 +1,82 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Text;
+
+namespace Revit.GARRILOR
+{
+    /// <summary>
+    /// Keeps settings as lines of the form "[Name]=Value".
+    /// </summary>
+    internal static class FileRoutines
+    {
+        public static void CreateOrUpdateIni()
+        {
+
+        }
+
+        /// <summary>
+        /// Sets one key in the settings file and rewrites the whole file. The first matching line
+        /// is replaced, a missing key is appended, and a missing file is created holding just that
+        /// line.
+        /// </summary>
+        public static void WriteorCreateValueAndIni(string IniFilePath, string ParameterName, string ValueToWrite)
+        {
+            Array FileArray;
+            List<string> IniFileInfo = new List<string>();
+            if (File.Exists(IniFilePath))
+            {
+                FileArray = File.ReadAllLines(IniFilePath);
+
+                IniFileInfo.AddRange(FileArray as ICollection<string>);
+                Array.Clear(FileArray, 0, FileArray.Length);
+
+
+                //check to see if info is already in it if so edit it, other wise add
+                int x;
+                int p = -1;
+                for (x = 0; x <= IniFileInfo.Count - 1; x++)
+                {
+
+                    // Contains matches the key anywhere in a line, so text before the bracket
+                    // still counts as a match.
+                    if (IniFileInfo[x].Contains("[" + ParameterName + "]=")) { p = x; break; }
+                }
+
+                if (p == -1)
+                {
+                    IniFileInfo.Insert(IniFileInfo.Count, ("[" + ParameterName + "]=" + ValueToWrite));
+                }
+                else
+                {
+
+                    IniFileInfo[p] = ("[" + ParameterName + "]=" + ValueToWrite);
+                }
+
+                FileArray = IniFileInfo.ToArray();
+
+
+                IEnumerable<String> AsEnumerable = FileArray as IEnumerable<String>;
+                // Encoding.Unicode writes UTF-16 with a byte-order mark, so other readers of this
+                // file must accept that encoding.
+                File.WriteAllLines(IniFilePath, AsEnumerable, Encoding.Unicode);
+            }
+            else
+            {
+                //IniFile doesn't exist, so add the parameter with the proper info.
+                IniFileInfo.Add("[" + ParameterName + "]=" + ValueToWrite);
+                FileArray = IniFileInfo.ToArray();
+                IEnumerable<String> AsEnumerable = FileArray as IEnumerable<String>;
+                File.WriteAllLines(IniFilePath, AsEnumerable, Encoding.Unicode);
+            }
+
+
+        }
+
+
+
+
+
+
+    }
+}
