@@ -5,6 +5,11 @@ Imports Autodesk.Revit.Attributes
 
 <Transaction(TransactionMode.Manual), Regeneration(RegenerationOption.Manual), Journaling(JournalingMode.NoCommandData)> _
 Public Class UpdateFamilyParamScheduler2
+    Implements IExternalCommand
+
+    Public Function Execute(ByVal revit As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
+        Return Execute(revit.Application)
+    End Function
 
     Public Function Execute(ByVal revitApp As UIApplication) As Result
 

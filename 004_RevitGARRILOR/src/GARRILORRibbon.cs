@@ -634,7 +634,7 @@ namespace Revit.GARRILOR
                 if (showSchedulerTool)
                 {
                     //Parameter Scheduler
-                    PushButtonData psButtonData = new PushButtonData("ParamScheduler", "Parameter\nScheduler", dllAddInPath, "Revit.GARRILOR.UpdateFamilyParamScheduler");
+                    PushButtonData psButtonData = new PushButtonData("ParamScheduler", "Parameter\nScheduler", dllAddInPath, "Revit.GARRILOR.UpdateFamilyParamScheduler2");
                     psButtonData.Image = LoadBitmap(Ribbon.Properties.Resources.ParameterScheduler16);
                     psButtonData.LargeImage = LoadBitmap(Ribbon.Properties.Resources.ParameterScheduler32);
                     psButtonData.ToolTip = "Import, export, and transfer Shared Parameters between projects, families, and Shared Parameter Files.";

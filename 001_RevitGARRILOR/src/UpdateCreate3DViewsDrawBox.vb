@@ -1,0 +1,32 @@
+Imports System.Reflection
+Imports Autodesk.Revit.DB
+Imports Autodesk.Revit.UI
+Imports Autodesk.Revit.Attributes
+
+<Transaction(TransactionMode.Manual), Regeneration(RegenerationOption.Manual), Journaling(JournalingMode.NoCommandData)> _
+Public Class UpdateCreate3DViewsDrawBox
+    Implements IExternalCommand
+
+    Public Function Execute(ByVal revit As ExternalCommandData, ByRef message As String, ByVal elements As ElementSet) As Result Implements IExternalCommand.Execute
+        Dim iChoice As Integer
+        iChoice = GetInquiry()
+        If iChoice = 3 Then
+            Return 0
+        End If
+        Dim Classname, AddinPath As String
+        Dim ClassFile As Assembly
+        Dim theClass, Args As Object
+        Dim thePath As String
+        Dim CR As New CommonRoutines
+        Classname = "Revit.GARRILOR.Create3DViewsDrawBox"
+        AddinPath = GetType(UpdateCreate3DViewsDrawBox).Assembly.Location.Replace("2018Bridge.dll", "2018AddIns.dll")
+        thePath = CR.GetNetworkPathForDll("2018AddIns.dll")
+        GetFileUpdates(AddinPath, thePath)
+        ClassFile = Assembly.LoadFrom(AddinPath)
+        theClass = ClassFile.CreateInstance(Classname)
+        Args = New Object() {revit, message, elements}
+        Execute = CInt(theClass.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, theClass, Args))
+
+    End Function
+
+End Class
