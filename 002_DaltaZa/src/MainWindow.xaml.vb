@@ -152,7 +152,7 @@ Partial Public Class MainWindow
 
         Dim UpdateFolder As String
 
-        UpdateFolder = UserAppDataPath & "\BradeRia Files\Updates\"
+        UpdateFolder = UserAppDataPath & "\RFTools Files\Updates\"
 
         My.Computer.FileSystem.CreateDirectory(UpdateFolder)
         Dim WebUpdateCurrentVersionPath As String
@@ -257,8 +257,8 @@ TestUpdates:
 
             If UseUpdateFolder = False Then
 
-                If File.Exists(UserAppDataPath & "\BradeRia Files\Updates\2018UpdatedLibraries\2018Bridge.dll") Or _
-                File.Exists("C:\BradeRia\2018UpdatedLibraries\2018Bridge.dll") Then
+                If File.Exists(UserAppDataPath & "\RFTools Files\Updates\2018UpdatedLibraries\2018Bridge.dll") Or _
+                File.Exists("C:\RFTools\2018UpdatedLibraries\2018Bridge.dll") Then
 
                     UseUpdateFolder = True
                     GoTo TestUpdates
@@ -345,7 +345,7 @@ TestUpdates:
                 My.Computer.FileSystem.CreateDirectory(InstallFolder)
 
                 If UseUpdateFolder = True Then
-                    My.Computer.FileSystem.CreateDirectory(UserAppDataPath & "\BradeRia Files\Updates\2018UpdatedLibraries\")
+                    My.Computer.FileSystem.CreateDirectory(UserAppDataPath & "\RFTools Files\Updates\2018UpdatedLibraries\")
                 End If
             Catch ex As Exception
             End Try
@@ -357,9 +357,9 @@ TryAgain:
                 Me.Dispatcher.BeginInvoke(New UpdateUIDelegate(AddressOf UpdateUI))
                 Dim NewInstallFolder As String = InstallFolder & sFile
 
-                Dim UpdatedLibraryPath As String = UserAppDataPath & "\BradeRia Files\Updates\2018UpdatedLibraries\" & sFile
+                Dim UpdatedLibraryPath As String = UserAppDataPath & "\RFTools Files\Updates\2018UpdatedLibraries\" & sFile
                 If (UseUpdateFolder Or File.Exists(UpdatedLibraryPath)) AndAlso Not sFile.Contains("2018Ribbon") Then
-                    NewInstallFolder = UserAppDataPath & "\BradeRia Files\Updates\2018UpdatedLibraries\" & sFile
+                    NewInstallFolder = UserAppDataPath & "\RFTools Files\Updates\2018UpdatedLibraries\" & sFile
                 End If
 
                 Dim AccessError As Boolean = False 'Only assign when error (catchs minor error)
