@@ -55,7 +55,7 @@ namespace Revit.GARRILOR
             {
                 string installmanagerpath = AppDataPath + "\\Autodesk\\ApplicationPlugins\\ZenvaRexToolsInstallManager2018.bundle\\ZenvaRexToolsInstallManager2018.addin";
                 string installsettingspath = MyDocsPath + "\\RFTools Files\\RFSettings.ini";
-                if (!File.Exists(installmanagerpath) && FileRoutines.GetValueFromUpdateIni("CreatedByInstallManager2018", installsettingspath) == "True")
+                if (!File.Exists(installmanagerpath) && GARRILORRibbon.ReadValueFromIni("CreatedByInstallManager2018", installsettingspath) == "True")
                 {
                     try
                     {
@@ -108,20 +108,20 @@ namespace Revit.GARRILOR
                 fp = fn + "Updates2018.ini";
                 if (File.Exists(fp))
                 {
-                    netupdateversion = FileRoutines.GetValueFromUpdateIni("2018ParameterXfmr", fp);
-                    netaddinsversion = FileRoutines.GetValueFromUpdateIni("2018AddIns", fp);
-                    netbridgeversion = FileRoutines.GetValueFromUpdateIni("2018Bridge", fp);
-                    netformgraphversion = FileRoutines.GetValueFromUpdateIni("2018FormGraph", fp);
-                    netribbonversion = FileRoutines.GetValueFromUpdateIni("2018Ribbon", fp);
+                    netupdateversion = GARRILORRibbon.ReadValueFromIni("2018ParameterXfmr", fp);
+                    netaddinsversion = GARRILORRibbon.ReadValueFromIni("2018AddIns", fp);
+                    netbridgeversion = GARRILORRibbon.ReadValueFromIni("2018Bridge", fp);
+                    netformgraphversion = GARRILORRibbon.ReadValueFromIni("2018FormGraph", fp);
+                    netribbonversion = GARRILORRibbon.ReadValueFromIni("2018Ribbon", fp);
                 }
                 else
                 {
                     FileRoutines.CreateNewUpdateIni();
-                    netupdateversion = FileRoutines.GetValueFromUpdateIni("2018ParameterXfmr", fp);
-                    netaddinsversion = FileRoutines.GetValueFromUpdateIni("2018AddIns", fp);
-                    netbridgeversion = FileRoutines.GetValueFromUpdateIni("2018Bridge", fp);
-                    netformgraphversion = FileRoutines.GetValueFromUpdateIni("2018FormGraph", fp);
-                    netribbonversion = FileRoutines.GetValueFromUpdateIni("2018Ribbon", fp);
+                    netupdateversion = GARRILORRibbon.ReadValueFromIni("2018ParameterXfmr", fp);
+                    netaddinsversion = GARRILORRibbon.ReadValueFromIni("2018AddIns", fp);
+                    netbridgeversion = GARRILORRibbon.ReadValueFromIni("2018Bridge", fp);
+                    netformgraphversion = GARRILORRibbon.ReadValueFromIni("2018FormGraph", fp);
+                    netribbonversion = GARRILORRibbon.ReadValueFromIni("2018Ribbon", fp);
                 }
 
                 string fwp = null;
@@ -137,11 +137,11 @@ namespace Revit.GARRILOR
                 string webtempcodeupdatestr = "Temp";
                 if (File.Exists(fwp))
                 {
-                    webupdates2014ini = FileRoutines.GetValueFromUpdateIni("2018ParameterXfmr", fwp);
-                    webupdates2015ini = FileRoutines.GetValueFromUpdateIni("2018AddIns", fwp);
-                    webupdates2016ini = FileRoutines.GetValueFromUpdateIni("2018Bridge", fwp);
-                    webupdates2017ini = FileRoutines.GetValueFromUpdateIni("2018FormGraph", fwp);
-                    webupdates2018ini = FileRoutines.GetValueFromUpdateIni("2018Ribbon", fwp);
+                    webupdates2014ini = GARRILORRibbon.ReadValueFromIni("2018ParameterXfmr", fwp);
+                    webupdates2015ini = GARRILORRibbon.ReadValueFromIni("2018AddIns", fwp);
+                    webupdates2016ini = GARRILORRibbon.ReadValueFromIni("2018Bridge", fwp);
+                    webupdates2017ini = GARRILORRibbon.ReadValueFromIni("2018FormGraph", fwp);
+                    webupdates2018ini = GARRILORRibbon.ReadValueFromIni("2018Ribbon", fwp);
                     webtempcodeupdatestr = webupdates2014ini + webupdates2015ini + webupdates2016ini + webupdates2017ini + webupdates2018ini;
                 }
                 else
@@ -158,7 +158,7 @@ namespace Revit.GARRILOR
                 string sfp = null;
                 sfp = docpath + "\\RFTools Files\\RFSettings.ini";
                 string settingsRetrieval = null;
-                settingsRetrieval = FileRoutines.GetValueFromUpdateIni("2018UpdateVersionToSkip", sfp);
+                settingsRetrieval = GARRILORRibbon.ReadValueFromIni("2018UpdateVersionToSkip", sfp);
                 if (webtempcodeupdatestr == settingsRetrieval)
                 {
                     ////skip update as they do not want to do it again

@@ -10,9 +10,17 @@ namespace Revit.GARRILOR
     /// </summary>
     internal static class FileRoutines
     {
-        public static void CreateOrUpdateIni()
+        /// <summary>
+        /// Creates My Documents\RFTools Files\Updates\Updates2018.ini with every library at version 1.0.0.
+        /// </summary>
+        public static void CreateNewUpdateIni()
         {
-
+            string UpdateFolder = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) + "\\RFTools Files\\Updates\\";
+            Directory.CreateDirectory(UpdateFolder);
+            foreach (string Library in new[] { "2018ParameterXfmr", "2018AddIns", "2018Bridge", "2018FormGraph", "2018Ribbon" })
+            {
+                WriteorCreateValueAndIni(UpdateFolder + "Updates2018.ini", Library, "1.0.0");
+            }
         }
 
         /// <summary>
