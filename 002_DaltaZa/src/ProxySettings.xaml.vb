@@ -3,15 +3,13 @@ Imports System.Windows
 ' *** Proxy Settings: saves the proxy address that the updater's downloads go through as [ProxyAddress] in RFSettings.ini
 Partial Public Class ProxySettings
 
-    Public Shared ReadOnly SettingsPath As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\RFTools Files\RFSettings.ini"
-
     Sub New()
         InitializeComponent()
-        AddressBox.Text = GetValueFromUpdateIni("ProxyAddress", SettingsPath)
+        AddressBox.Text = GetValueFromUpdateIni("ProxyAddress", WebFileDownloader.SettingsPath)
     End Sub
 
     Private Sub OKButton_Click(sender As Object, e As RoutedEventArgs) Handles OKButton.Click
-        WriteValueToIni(SettingsPath, "ProxyAddress", AddressBox.Text.Trim)
+        WriteValueToIni(WebFileDownloader.SettingsPath, "ProxyAddress", AddressBox.Text.Trim)
         DialogResult = True
     End Sub
 

@@ -10,6 +10,9 @@ Public Class WebFileDownloader
     Public Event FileDownloadFailed(ByVal ex As Exception)
     Public Event FileDownloadStopped()
 
+    ' *** Where ProxySettings saves [ProxyAddress]
+    Public Shared ReadOnly SettingsPath As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\RFTools Files\RFSettings.ini"
+
     Private StopRequested As Boolean
 
     Public Sub DownloadFile(ByVal URL As String, ByVal Location As String)
@@ -62,7 +65,7 @@ Public Class WebFileDownloader
     End Function
 
     Private Function GetProxy() As IWebProxy
-        Dim ProxyAddress As String = GetValueFromUpdateIni("ProxyAddress", ProxySettings.SettingsPath)
+        Dim ProxyAddress As String = GetValueFromUpdateIni("ProxyAddress", SettingsPath)
         If ProxyAddress = "" Then Return WebRequest.DefaultWebProxy
         Return New WebProxy(ProxyAddress)
     End Function

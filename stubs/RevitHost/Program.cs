@@ -37,9 +37,17 @@ static class Program
 
         for (int i = 0; i + 1 < args.Length; i += 2)
         {
-            IExternalCommand command = (IExternalCommand)Create(args[i], args[i + 1]);
             string message = "";
-            Console.WriteLine("Execute " + args[i + 1] + ": " + command.Execute(new ExternalCommandData(), ref message, new ElementSet()));
+            try
+            {
+                IExternalCommand command = (IExternalCommand)Create(args[i], args[i + 1]);
+                Console.WriteLine("Execute " + args[i + 1] + ": " + command.Execute(new ExternalCommandData(), ref message, new ElementSet()));
+            }
+            catch (Exception e)
+            {
+                // Revit reports a command that throws as failed and goes on.
+                Console.WriteLine("Execute " + args[i + 1] + ": Failed: " + (e.InnerException ?? e).Message);
+            }
         }
 
         foreach (IExternalApplication app in started)
