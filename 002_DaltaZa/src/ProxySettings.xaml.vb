@@ -1,5 +1,3 @@
-Imports System.Windows
-
 ' *** Proxy Settings: saves the proxy address that the updater's downloads go through as [ProxyAddress] in RFSettings.ini
 Partial Public Class ProxySettings
 

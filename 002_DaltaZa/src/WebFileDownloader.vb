@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Net
-
 ' *** Downloads the updater's files from the web through the proxy that ProxySettings saved, else the system's
 Public Class WebFileDownloader
 

@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Windows.Forms;
+using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
 using Revit.GARRILOR;
 using Xunit;
@@ -75,5 +76,13 @@ public class RibbonTests
         Assert.Equal(new[] { "RF Tools Update", "RF Tools Update" }, Dialogs.Answering(() => ribbon.OnShutdown(revit), DialogResult.No, DialogResult.No));
         Assert.Contains("[2018Ribbon]=1.0.0", File.ReadAllLines(UpdatesIni));
         Assert.Equal(5, File.ReadAllLines(UpdatesIni).Length);
+    }
+
+    [Fact]
+    public void GetUpdatesWritesTheUpdaterIntoTheUpdatesFolderAndStartsIt()
+    {
+        string message = "";
+        Assert.Equal(Result.Succeeded, new ManualUpdatesCheck().Execute(new ExternalCommandData(), ref message, new ElementSet()));
+        Assert.Equal("MZ", File.ReadAllText(Path.Combine(Path.GetDirectoryName(UpdatesIni), "2018RFToolsWebUpdtr.exe")).Substring(0, 2));
     }
 }
