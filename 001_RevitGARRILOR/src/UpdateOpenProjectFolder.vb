@@ -26,6 +26,7 @@ Public Class UpdateOpenProjectFolder
         theClass = ClassFile.CreateInstance(Classname)
         Args = New Object() {revit, message, elements}
         Execute = CInt(theClass.GetType.InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, theClass, Args))
+        message = Args(1)
 
     End Function
 

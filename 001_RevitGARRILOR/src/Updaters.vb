@@ -44,6 +44,7 @@ Public Class UpdateElecFixtureCktTagger
         args(2) = elements
         Dim response As Integer = ClassObject.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod,
                                                                      Nothing, ClassObject, args)
+        message = args(1)
         Return response
 
     End Function
@@ -78,6 +79,7 @@ Public Class UpdateHomeRunCreator
         args(2) = elements
         Dim response As Integer = ClassObject.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod,
                                                                      Nothing, ClassObject, args)
+        message = args(1)
         Return response
 
     End Function
@@ -112,6 +114,7 @@ Public Class UpdateTrainingSurvey
         args(2) = elements
         Dim response As Integer = ClassObject.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod,
                                                                      Nothing, ClassObject, args)
+        message = args(1)
         Return response
 
     End Function
@@ -150,6 +153,7 @@ Public Class UpdateFamilyLoadForm
             args(1) = message
             args(2) = elements
             Dim response As Integer = ClassObject.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ClassObject, args)
+            message = args(1)
             Return response
 
         End If
@@ -201,6 +205,7 @@ Public Class UpdateAHUWizard
             args(1) = message
             args(2) = elements
             Dim response As Integer = ClassObject.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ClassObject, args)
+            message = args(1)
             Return response
 
         End If
@@ -279,6 +284,7 @@ Public Class UpdateAshraeViewer
             args(1) = message
             args(2) = elements
             Dim response As Integer = ClassObject.GetType().InvokeMember("Execute", BindingFlags.InvokeMethod, Nothing, ClassObject, args)
+            message = args(1)
             Return response
 
         End If
