@@ -44,6 +44,7 @@ Partial Public Class MainWindow
     Dim WebVersion_FormGraph As String
     Dim WebVersion_Ribbon As String
     Dim QuietInstall As Boolean
+    Dim UpdateReported As Boolean
 
 #Region "delegates"
     Private Delegate Sub UpdateUIDelegate()
@@ -180,7 +181,9 @@ Partial Public Class MainWindow
             MyFileDownload = New WebFileDownloader()
             MyFileDownload.DownloadFile("https://www.toolvendor.example/updates/WebUpdates" & VersionYear & ".ini", WebUpdateVersionPath)
         Catch ex As Exception
-            MsgBox("Error retrieving updates: " & ex.Message, , "Unable To Connect To Web Updates")
+            If QuietInstall = False Then
+                MsgBox("Error retrieving updates: " & ex.Message, , "Unable To Connect To Web Updates")
+            End If
         End Try
 
         If File.Exists(WebUpdateVersionPath) Then
@@ -203,35 +206,35 @@ TestUpdates:
         Dim UpdatesToPerform() As String
         ReDim Preserve UpdatesToPerform(0)
         Dim cUpdates As Integer = 0
-        If WebVersion_ParameterXfmr > CurrentVersion_ParameterXfmr Or _
+        If IsLaterVersion(WebVersion_ParameterXfmr, CurrentVersion_ParameterXfmr) Or _
             PerformForceUpdate = True Or _
             UseUpdateFolder Then
             ReDim Preserve UpdatesToPerform(cUpdates)
             UpdatesToPerform(cUpdates) = VersionYear & "ParameterXfmr.dll"
             cUpdates = cUpdates + 1
         End If
-        If WebVersion_AddIns > CurrentVersion_AddIns Or _
+        If IsLaterVersion(WebVersion_AddIns, CurrentVersion_AddIns) Or _
             PerformForceUpdate = True Or _
             UseUpdateFolder Then
             ReDim Preserve UpdatesToPerform(cUpdates)
             UpdatesToPerform(cUpdates) = VersionYear & "AddIns.dll"
             cUpdates = cUpdates + 1
         End If
-        If WebVersion_Bridge > CurrentVersion_Bridge Or _
+        If IsLaterVersion(WebVersion_Bridge, CurrentVersion_Bridge) Or _
         PerformForceUpdate = True Or _
         UseUpdateFolder Then
             ReDim Preserve UpdatesToPerform(cUpdates)
             UpdatesToPerform(cUpdates) = VersionYear & "Bridge.dll"
             cUpdates = cUpdates + 1
         End If
-        If WebVersion_FormGraph > CurrentVersion_FormGraph Or _
+        If IsLaterVersion(WebVersion_FormGraph, CurrentVersion_FormGraph) Or _
             PerformForceUpdate = True Or _
             UseUpdateFolder Then
             ReDim Preserve UpdatesToPerform(cUpdates)
             UpdatesToPerform(cUpdates) = VersionYear & "FormGraph.dll"
             cUpdates = cUpdates + 1
         End If
-        If WebVersion_Ribbon > CurrentVersion_Ribbon Or PerformForceUpdate = True Then
+        If IsLaterVersion(WebVersion_Ribbon, CurrentVersion_Ribbon) Or PerformForceUpdate = True Then
             ReDim Preserve UpdatesToPerform(cUpdates)
             UpdatesToPerform(cUpdates) = VersionYear & "Ribbon.dll"
             cUpdates = cUpdates + 1
@@ -334,6 +337,8 @@ TestUpdates:
                                                            sUpdate, _
                                                            UpdateFolder & sUpdate) = True Then
                     fileNames.Add(sUpdate)
+                Else
+                    ErrorOccurred = True
                 End If
                 cCheck = cCheck + 1
             Next
@@ -471,6 +476,7 @@ SkipError:
             If QuietInstall = False Then
                 MsgBox("Error: " & ex.Message)
             End If
+            ErrorOccurred = True
 
         End Try
         If ErrorOccurred Then
@@ -494,12 +500,14 @@ AllDone:
         lblProgress.Content = ProgressMessage
         CancelButton.IsEnabled = Not (CancelDisable)
         ForceUpdateButton.IsEnabled = ShowForceUpdate
-        If LabelMessage = "Update Completed With Errors" Then
+        If LabelMessage = "Update Completed With Errors" AndAlso Not UpdateReported Then
+            UpdateReported = True
             If QuietInstall = False Then
                 MsgBox("Update Completed With Errors", , "RF Tools Updater")
             End If
             Me.Close()
-        ElseIf LabelMessage = "Finished Update" Then
+        ElseIf LabelMessage = "Finished Update" AndAlso Not UpdateReported Then
+            UpdateReported = True
             If QuietInstall = False Then
                 MsgBox("Finished Update", , "RF Tools Updater")
             End If

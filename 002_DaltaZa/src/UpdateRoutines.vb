@@ -11,4 +11,15 @@ Module UpdateRoutines
         Next
     End Sub
 
+    Public Function IsLaterVersion(ByVal NewVersion As String, ByVal OldVersion As String) As Boolean
+
+        ' *** Compares the versions part by part as numbers, so that 2.0.0.10 is later than 2.0.0.9;
+        ' *** where either is no version, they are compared as text
+
+        Dim NewParts As Version = Nothing
+        Dim OldParts As Version = Nothing
+        If Version.TryParse(NewVersion, NewParts) AndAlso Version.TryParse(OldVersion, OldParts) Then Return NewParts > OldParts
+        Return NewVersion > OldVersion
+    End Function
+
 End Module
