@@ -35,6 +35,9 @@ namespace Revit.GARRILOR
         [DllImport("user32.dll")]
         private static extern int GetWindowText(IntPtr hWnd, StringBuilder text, int count);
 
+        [DllImport("gdi32.dll")]
+        private static extern bool DeleteObject(IntPtr hObject);
+
         private string GetActiveWindowTitle()
         {
             const int nChars = 256;
@@ -171,25 +174,25 @@ namespace Revit.GARRILOR
 
                 updatescount2 = 0;
                 //If new IPN file has a later version than the installed IPN file queue IPN file for updates and iterate
-                if (webupdates2014ini.CompareTo(netupdateversion) > 0)
+                if (FileRoutines.CompareVersions(webupdates2014ini, netupdateversion) > 0)
                 {
                     Array.Resize(ref revfilesneedingupdatestr, updatescount2 + 1);
                     revfilesneedingupdatestr[updatescount2] = "2018ParameterXfmr.dll";
                     updatescount2++;
                 }
-                if (webupdates2015ini.CompareTo(netaddinsversion) > 0)
+                if (FileRoutines.CompareVersions(webupdates2015ini, netaddinsversion) > 0)
                 {
                     Array.Resize(ref revfilesneedingupdatestr, updatescount2 + 1);
                     revfilesneedingupdatestr[updatescount2] = "2018AddIns.dll";
                     updatescount2++;
                 }
-                if (webupdates2016ini.CompareTo(netbridgeversion) > 0)
+                if (FileRoutines.CompareVersions(webupdates2016ini, netbridgeversion) > 0)
                 {
                     Array.Resize(ref revfilesneedingupdatestr, updatescount2 + 1);
                     revfilesneedingupdatestr[updatescount2] = "2018Bridge.dll";
                     updatescount2++;
                 }
-                if (webupdates2017ini.CompareTo(netformgraphversion) > 0)
+                if (FileRoutines.CompareVersions(webupdates2017ini, netformgraphversion) > 0)
                 {
                     Array.Resize(ref revfilesneedingupdatestr, updatescount2 + 1);
                     revfilesneedingupdatestr[updatescount2] = "2018FormGraph.dll";
@@ -198,7 +201,7 @@ namespace Revit.GARRILOR
 
                 //If new Ribbon file has a later version than the installed Ribbon file queue Ribbon file for updates 
                 bool shouldReloadRibbon = false;
-                if (webupdates2018ini.CompareTo(netribbonversion) > 0)
+                if (FileRoutines.CompareVersions(webupdates2018ini, netribbonversion) > 0)
                 {
                     Array.Resize(ref revfilesneedingupdatestr, updatescount2 + 1);
                     revfilesneedingupdatestr[updatescount2] = "2018Ribbon.dll";
@@ -277,6 +280,7 @@ namespace Revit.GARRILOR
                             }
                             else
                             {
+                                System.Windows.Forms.MessageBox.Show("The update could not be started: " + exe.Message, "RF Tools Update");
                             }
                         }
                     }
@@ -530,11 +534,6 @@ namespace Revit.GARRILOR
                     {
                         dllAddInPath = updatedBridgePath;
                     }
-                    else if (File.Exists("C:\\RFTools\\2018UpdatedLibraries\\2018Bridge.dll"))
-                    {
-                        updatedBridgePath = "C:\\RFTools\\2018UpdatedLibraries\\2018Bridge.dll";
-                        dllAddInPath = updatedBridgePath;
-                    }
                 }
 
                 application.CreateRibbonTab(toolbarNameStr);
@@ -543,7 +542,7 @@ namespace Revit.GARRILOR
                 string sharedPanelName = null;
                 sharedPanelName = "Shared Tools";
                 RibbonPanel sharedPanel = null;
-                if (showRayCastTools | showZoomSelection | showOpenCADLink | showOpenProjectFolderTool | showDraftXLTool | showParameterLinker | showSchedulerTool | showSectionBox | showParameterTransformer | showElementTagTool)
+                if (showRayCastTools | showZoomSelection | showOpenCADLink | showOpenProjectFolderTool | showDraftXLTool | showParameterLinker | showSchedulerTool | showSectionBox | showParameterTransformer | showElementTagTool | showProjectSetup | showExportRVTNWCTool)
                 {
                     sharedPanel = application.CreateRibbonPanel(toolbarNameStr, sharedPanelName);
                 }
@@ -991,11 +990,14 @@ namespace Revit.GARRILOR
 
         private BitmapSource LoadBitmap(System.Drawing.Bitmap source)
         {
-            return System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(
-              source.GetHbitmap(),
+            IntPtr hBitmap = source.GetHbitmap();
+            BitmapSource bitmap = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(
+              hBitmap,
               IntPtr.Zero,
               Int32Rect.Empty,
               BitmapSizeOptions.FromEmptyOptions());
+            DeleteObject(hBitmap);
+            return bitmap;
         }
 
         public void CheckRibbonUpdates()
@@ -1116,7 +1118,7 @@ namespace Revit.GARRILOR
                 iniPath2 = "C:\\Revit\\Common\\FilePaths.ini";
                 if (File.Exists(iniPath2))
                 {
-                    System.IO.File.WriteAllText(iniPath, Ribbon.Properties.Resources.RFTools);
+                    System.IO.File.WriteAllText("C:\\Revit\\Common\\RFTools.ini", Ribbon.Properties.Resources.RFTools);
                 }
             }
         }

@@ -38,15 +38,17 @@ public class InstallManagerTests
     public void LaterStartReplacesOnlyOlderLibrariesAndRecordsTheirVersions()
     {
         new Revit.GARRILOR.RFInstallManager().OnStartup(revit);
-        string addIns = Path.Combine(Contents, "2018AddIns.dll"), bridge = Path.Combine(Contents, "2018Bridge.dll");
+        string addIns = Path.Combine(Contents, "2018AddIns.dll"), bridge = Path.Combine(Contents, "2018Bridge.dll"), parameterXfmr = Path.Combine(Contents, "2018ParameterXfmr.dll");
         File.Copy(Path.Combine(Contents, "2018FormGraph.dll"), addIns, true);
+        File.Copy(typeof(InstallManagerTests).Assembly.Location, parameterXfmr, true);
         DateTime bridgeWritten = new DateTime(2018, 1, 1);
         File.SetLastWriteTime(bridge, bridgeWritten);
 
         Assert.Empty(Dialogs.Answering(() => new Revit.GARRILOR.RFInstallManager().OnStartup(revit)));
 
         Assert.Equal("2.0.0.10", FileVersionInfo.GetVersionInfo(addIns).FileVersion);
+        Assert.Equal("2.0.0.10", FileVersionInfo.GetVersionInfo(parameterXfmr).FileVersion);
         Assert.Equal(bridgeWritten, File.GetLastWriteTime(bridge));
-        Assert.Equal(new[] { "[2018AddIns]=2.0.0.10" }, File.ReadAllLines(Path.Combine(Documents, "Updates", "Updates2018.ini")));
+        Assert.Equal(new[] { "[2018AddIns]=2.0.0.10", "[2018ParameterXfmr]=2.0.0.10" }, File.ReadAllLines(Path.Combine(Documents, "Updates", "Updates2018.ini")));
     }
 }

@@ -64,7 +64,7 @@ public class RibbonTests
     [Fact]
     public void ShutdownWritesTheUpdaterWhenTheUpdateIsWanted()
     {
-        WriteUpdatesIni("2.0.0.09");
+        WriteUpdatesIni("2.0.0.9");
         Assert.Equal(new[] { "RF Tools Update" }, Dialogs.Answering(() => ribbon.OnShutdown(revit), DialogResult.Yes));
         Assert.Equal("MZ", File.ReadAllText(Updater).Substring(0, 2));
     }

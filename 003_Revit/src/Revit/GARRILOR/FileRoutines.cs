@@ -24,6 +24,18 @@ namespace Revit.GARRILOR
         }
 
         /// <summary>
+        /// Compares two library versions part by part as numbers, so that 2.0.0.10 is later than 2.0.0.9; where either
+        /// is no version, they are compared as text.
+        /// </summary>
+        public static int CompareVersions(string First, string Second)
+        {
+            Version FirstVersion, SecondVersion;
+            if (Version.TryParse(First, out FirstVersion) && Version.TryParse(Second, out SecondVersion))
+                return FirstVersion.CompareTo(SecondVersion);
+            return String.Compare(First, Second);
+        }
+
+        /// <summary>
         /// Sets one key in the settings file and rewrites the whole file. The first matching line
         /// is replaced, a missing key is appended, and a missing file is created holding just that
         /// line.

@@ -103,7 +103,7 @@ namespace Revit.GARRILOR
                     if (File.Exists(LocalDLLName))
                     {
                         //compare version of local dll to version of lastest version
-                        if (String.Compare(System.Diagnostics.FileVersionInfo.GetVersionInfo(LocalDLLName).FileVersion.ToString(),ribbondllver) <0)
+                        if (FileRoutines.CompareVersions(System.Diagnostics.FileVersionInfo.GetVersionInfo(LocalDLLName).FileVersion.ToString(),ribbondllver) <0)
                         {  //version on disk is older than latest version -update it.
                             // Failures are swallowed so the remaining libraries are still checked.
                             // The version is recorded only after the write succeeds, because an
@@ -125,7 +125,7 @@ namespace Revit.GARRILOR
                     if (File.Exists(LocalDLLName))
                     {
                         //compare version of local dll to version of lastest version
-                        if (String.Compare(System.Diagnostics.FileVersionInfo.GetVersionInfo(LocalDLLName).FileVersion.ToString(), bridgedllver) <0)
+                        if (FileRoutines.CompareVersions(System.Diagnostics.FileVersionInfo.GetVersionInfo(LocalDLLName).FileVersion.ToString(), bridgedllver) <0)
                         {  //version on disk is older than latest version -update it.
                             try
                             {
@@ -144,7 +144,7 @@ namespace Revit.GARRILOR
                     if (File.Exists(LocalDLLName))
                     {
                         //compare version of local dll to version of lastest version
-                        if (String.Compare(System.Diagnostics.FileVersionInfo.GetVersionInfo(LocalDLLName).FileVersion.ToString(), addinsdllver) <0)
+                        if (FileRoutines.CompareVersions(System.Diagnostics.FileVersionInfo.GetVersionInfo(LocalDLLName).FileVersion.ToString(), addinsdllver) <0)
                         {  //version on disk is older than latest version -update it.
                             try
                             {
@@ -162,7 +162,7 @@ namespace Revit.GARRILOR
                     if (File.Exists(LocalDLLName))
                     {
                         //compare version of local dll to version of lastest version
-                        if (String.Compare(System.Diagnostics.FileVersionInfo.GetVersionInfo(LocalDLLName).FileVersion.ToString(), paramxfmrdllver) <0)
+                        if (FileRoutines.CompareVersions(System.Diagnostics.FileVersionInfo.GetVersionInfo(LocalDLLName).FileVersion.ToString(), paramxfmrdllver) <0)
                         {  //version on disk is older than latest version -update it.
                             try
                             {
@@ -180,7 +180,7 @@ namespace Revit.GARRILOR
                     if (File.Exists(LocalDLLName))
                     {
                         //compare version of local dll to version of lastest version
-                        if (String.Compare(System.Diagnostics.FileVersionInfo.GetVersionInfo(LocalDLLName).FileVersion.ToString(), rfformgraphdllver) <0)
+                        if (FileRoutines.CompareVersions(System.Diagnostics.FileVersionInfo.GetVersionInfo(LocalDLLName).FileVersion.ToString(), rfformgraphdllver) <0)
                         {  //version on disk is older than latest version -update it.
                             try
                             {
