@@ -41,9 +41,8 @@ namespace Revit.GARRILOR
         private string GetActiveWindowTitle()
         {
             const int nChars = 256;
-            IntPtr handle = IntPtr.Zero;
             StringBuilder sb = new StringBuilder(nChars);
-            handle = GetForegroundWindow();
+            IntPtr handle = GetForegroundWindow();
 
             if (GetWindowText(handle, sb, nChars) > 0)
             {
@@ -63,8 +62,8 @@ namespace Revit.GARRILOR
                     try
                     {
                         File.Delete(installsettingspath);
-                        string installmanagerpath2 = UserAppDataPath + "\\Autodesk\\Revit\\Addins\\2018\\ZenvarexToolsForRevit2018.addin";
-                        File.Delete(installmanagerpath2);
+                        string ribbonmanifestpath = UserAppDataPath + "\\Autodesk\\Revit\\Addins\\2018\\ZenvarexToolsForRevit2018.addin";
+                        File.Delete(ribbonmanifestpath);
                     }
                     catch (Exception) { }
                 }
@@ -84,85 +83,77 @@ namespace Revit.GARRILOR
 
         public Autodesk.Revit.UI.Result OnShutdown(Autodesk.Revit.UI.UIControlledApplication application)
         {
-            int _overwriteAction = 1;
-
             if (System.Environment.UserDomainName.ToUpper().Contains("GARNETRA2") == true)
             {
                 CheckRibbonUpdates();
             }
             else
             {
-                string docpath = null;
-                docpath = System.Environment.GetFolderPath(Environment.SpecialFolder.Personal);
-                string netupdateversion = null;
+                string docpath = System.Environment.GetFolderPath(Environment.SpecialFolder.Personal);
+                string netparameterxfmrversion = null;
                 string netaddinsversion = null;
                 string netbridgeversion = null;
                 string netformgraphversion = null;
                 string netribbonversion = null;
-                string webupdates2014ini = null;
-                string webupdates2015ini = null;
-                string webupdates2016ini = null;
-                string webupdates2017ini = null;
-                string webupdates2018ini = null;
-                string fn = null;
-                fn = docpath + "\\RFTools Files\\Updates\\";
-                Directory.CreateDirectory(fn);
-                string fp = null;
-                fp = fn + "Updates2018.ini";
-                if (File.Exists(fp))
+                string webparameterxfmrversion = null;
+                string webaddinsversion = null;
+                string webbridgeversion = null;
+                string webformgraphversion = null;
+                string webribbonversion = null;
+                string updatesfolder = docpath + "\\RFTools Files\\Updates\\";
+                Directory.CreateDirectory(updatesfolder);
+                string updatesinipath = updatesfolder + "Updates2018.ini";
+                if (File.Exists(updatesinipath))
                 {
-                    netupdateversion = GARRILORRibbon.ReadValueFromIni("2018ParameterXfmr", fp);
-                    netaddinsversion = GARRILORRibbon.ReadValueFromIni("2018AddIns", fp);
-                    netbridgeversion = GARRILORRibbon.ReadValueFromIni("2018Bridge", fp);
-                    netformgraphversion = GARRILORRibbon.ReadValueFromIni("2018FormGraph", fp);
-                    netribbonversion = GARRILORRibbon.ReadValueFromIni("2018Ribbon", fp);
+                    netparameterxfmrversion = GARRILORRibbon.ReadValueFromIni("2018ParameterXfmr", updatesinipath);
+                    netaddinsversion = GARRILORRibbon.ReadValueFromIni("2018AddIns", updatesinipath);
+                    netbridgeversion = GARRILORRibbon.ReadValueFromIni("2018Bridge", updatesinipath);
+                    netformgraphversion = GARRILORRibbon.ReadValueFromIni("2018FormGraph", updatesinipath);
+                    netribbonversion = GARRILORRibbon.ReadValueFromIni("2018Ribbon", updatesinipath);
                 }
                 else
                 {
                     FileRoutines.CreateNewUpdateIni();
-                    netupdateversion = GARRILORRibbon.ReadValueFromIni("2018ParameterXfmr", fp);
-                    netaddinsversion = GARRILORRibbon.ReadValueFromIni("2018AddIns", fp);
-                    netbridgeversion = GARRILORRibbon.ReadValueFromIni("2018Bridge", fp);
-                    netformgraphversion = GARRILORRibbon.ReadValueFromIni("2018FormGraph", fp);
-                    netribbonversion = GARRILORRibbon.ReadValueFromIni("2018Ribbon", fp);
+                    netparameterxfmrversion = GARRILORRibbon.ReadValueFromIni("2018ParameterXfmr", updatesinipath);
+                    netaddinsversion = GARRILORRibbon.ReadValueFromIni("2018AddIns", updatesinipath);
+                    netbridgeversion = GARRILORRibbon.ReadValueFromIni("2018Bridge", updatesinipath);
+                    netformgraphversion = GARRILORRibbon.ReadValueFromIni("2018FormGraph", updatesinipath);
+                    netribbonversion = GARRILORRibbon.ReadValueFromIni("2018Ribbon", updatesinipath);
                 }
 
-                string fwp = null;
-                fwp = fn + "WebUpdates2018.ini";
+                string webupdatesinipath = updatesfolder + "WebUpdates2018.ini";
                 try
                 {
                     System.Net.WebClient myWebClient = new System.Net.WebClient();
                     myWebClient.Proxy = System.Net.WebRequest.DefaultWebProxy;
                     myWebClient.Proxy.Credentials = System.Net.CredentialCache.DefaultCredentials;
-                    myWebClient.DownloadFile("https://www.zenvarexprojects.com/updates/WebUpdates2018.ini", fwp);
+                    myWebClient.DownloadFile("https://www.zenvarexprojects.com/updates/WebUpdates2018.ini", webupdatesinipath);
                 }
                 catch (Exception) { }
-                string webtempcodeupdatestr = "Temp";
-                if (File.Exists(fwp))
+                string webversionsstr = "Temp";
+                if (File.Exists(webupdatesinipath))
                 {
-                    webupdates2014ini = GARRILORRibbon.ReadValueFromIni("2018ParameterXfmr", fwp);
-                    webupdates2015ini = GARRILORRibbon.ReadValueFromIni("2018AddIns", fwp);
-                    webupdates2016ini = GARRILORRibbon.ReadValueFromIni("2018Bridge", fwp);
-                    webupdates2017ini = GARRILORRibbon.ReadValueFromIni("2018FormGraph", fwp);
-                    webupdates2018ini = GARRILORRibbon.ReadValueFromIni("2018Ribbon", fwp);
-                    webtempcodeupdatestr = webupdates2014ini + webupdates2015ini + webupdates2016ini + webupdates2017ini + webupdates2018ini;
+                    webparameterxfmrversion = GARRILORRibbon.ReadValueFromIni("2018ParameterXfmr", webupdatesinipath);
+                    webaddinsversion = GARRILORRibbon.ReadValueFromIni("2018AddIns", webupdatesinipath);
+                    webbridgeversion = GARRILORRibbon.ReadValueFromIni("2018Bridge", webupdatesinipath);
+                    webformgraphversion = GARRILORRibbon.ReadValueFromIni("2018FormGraph", webupdatesinipath);
+                    webribbonversion = GARRILORRibbon.ReadValueFromIni("2018Ribbon", webupdatesinipath);
+                    webversionsstr = webparameterxfmrversion + webaddinsversion + webbridgeversion + webformgraphversion + webribbonversion;
                 }
                 else
                 {
-                    webupdates2014ini = "2.0.0.10";
-                    webupdates2015ini = "2.0.0.10";
-                    webupdates2016ini = "2.0.0.03";
-                    webupdates2017ini = "1.0.0.00";
-                    webupdates2018ini = "2.0.0.03";
+                    webparameterxfmrversion = "2.0.0.10";
+                    webaddinsversion = "2.0.0.10";
+                    webbridgeversion = "2.0.0.03";
+                    webformgraphversion = "1.0.0.00";
+                    webribbonversion = "2.0.0.03";
                 }
 
                 ////User does not want updates offered check desire to check again for new updates in case data got corrupted 
 
-                string sfp = null;
-                sfp = docpath + "\\RFTools Files\\RFSettings.ini";
-                string settingsRetrieval = null;
-                settingsRetrieval = GARRILORRibbon.ReadValueFromIni("2018UpdateVersionToSkip", sfp);
-                if (webtempcodeupdatestr == settingsRetrieval)
+                string settingsinipath = docpath + "\\RFTools Files\\RFSettings.ini";
+                string settingsRetrieval = GARRILORRibbon.ReadValueFromIni("2018UpdateVersionToSkip", settingsinipath);
+                if (webversionsstr == settingsRetrieval)
                 {
                     ////skip update as they do not want to do it again
                     return Autodesk.Revit.UI.Result.Succeeded;
@@ -170,60 +161,56 @@ namespace Revit.GARRILOR
 
                 string[] revfilesneedingupdatestr = null;
                 Array.Resize(ref revfilesneedingupdatestr, 1);
-                int updatescount2 = 0;
+                int updatescount = 0;
 
-                updatescount2 = 0;
                 //If new IPN file has a later version than the installed IPN file queue IPN file for updates and iterate
-                if (FileRoutines.CompareVersions(webupdates2014ini, netupdateversion) > 0)
+                if (FileRoutines.CompareVersions(webparameterxfmrversion, netparameterxfmrversion) > 0)
                 {
-                    Array.Resize(ref revfilesneedingupdatestr, updatescount2 + 1);
-                    revfilesneedingupdatestr[updatescount2] = "2018ParameterXfmr.dll";
-                    updatescount2++;
+                    Array.Resize(ref revfilesneedingupdatestr, updatescount + 1);
+                    revfilesneedingupdatestr[updatescount] = "2018ParameterXfmr.dll";
+                    updatescount++;
                 }
-                if (FileRoutines.CompareVersions(webupdates2015ini, netaddinsversion) > 0)
+                if (FileRoutines.CompareVersions(webaddinsversion, netaddinsversion) > 0)
                 {
-                    Array.Resize(ref revfilesneedingupdatestr, updatescount2 + 1);
-                    revfilesneedingupdatestr[updatescount2] = "2018AddIns.dll";
-                    updatescount2++;
+                    Array.Resize(ref revfilesneedingupdatestr, updatescount + 1);
+                    revfilesneedingupdatestr[updatescount] = "2018AddIns.dll";
+                    updatescount++;
                 }
-                if (FileRoutines.CompareVersions(webupdates2016ini, netbridgeversion) > 0)
+                if (FileRoutines.CompareVersions(webbridgeversion, netbridgeversion) > 0)
                 {
-                    Array.Resize(ref revfilesneedingupdatestr, updatescount2 + 1);
-                    revfilesneedingupdatestr[updatescount2] = "2018Bridge.dll";
-                    updatescount2++;
+                    Array.Resize(ref revfilesneedingupdatestr, updatescount + 1);
+                    revfilesneedingupdatestr[updatescount] = "2018Bridge.dll";
+                    updatescount++;
                 }
-                if (FileRoutines.CompareVersions(webupdates2017ini, netformgraphversion) > 0)
+                if (FileRoutines.CompareVersions(webformgraphversion, netformgraphversion) > 0)
                 {
-                    Array.Resize(ref revfilesneedingupdatestr, updatescount2 + 1);
-                    revfilesneedingupdatestr[updatescount2] = "2018FormGraph.dll";
-                    updatescount2++;
+                    Array.Resize(ref revfilesneedingupdatestr, updatescount + 1);
+                    revfilesneedingupdatestr[updatescount] = "2018FormGraph.dll";
+                    updatescount++;
                 }
 
                 //If new Ribbon file has a later version than the installed Ribbon file queue Ribbon file for updates 
-                bool shouldReloadRibbon = false;
-                if (FileRoutines.CompareVersions(webupdates2018ini, netribbonversion) > 0)
+                if (FileRoutines.CompareVersions(webribbonversion, netribbonversion) > 0)
                 {
-                    Array.Resize(ref revfilesneedingupdatestr, updatescount2 + 1);
-                    revfilesneedingupdatestr[updatescount2] = "2018Ribbon.dll";
-                    updatescount2++;
-                    shouldReloadRibbon = true;
+                    Array.Resize(ref revfilesneedingupdatestr, updatescount + 1);
+                    revfilesneedingupdatestr[updatescount] = "2018Ribbon.dll";
+                    updatescount++;
                 }
 
                 //If array has no files needing updates end sub
-                if (updatescount2 == 0)
+                if (updatescount == 0)
                 {
                 }
                 else
                 {
-                    System.Windows.Forms.DialogResult dialogResult44 = System.Windows.Forms.MessageBox.Show("New features for ZenvaRex Tools for Revit are now available.  Would you like to update now?\n\nRelease notes are available using the documentation button or on www.zenvarexprojects.com", "RF Tools Update", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question,
+                    System.Windows.Forms.DialogResult updateAnswer = System.Windows.Forms.MessageBox.Show("New features for ZenvaRex Tools for Revit are now available.  Would you like to update now?\n\nRelease notes are available using the documentation button or on www.zenvarexprojects.com", "RF Tools Update", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question,
                     System.Windows.Forms.MessageBoxDefaultButton.Button1);
-                    if (dialogResult44 == System.Windows.Forms.DialogResult.Yes)
+                    if (updateAnswer == System.Windows.Forms.DialogResult.Yes)
                     {
                         try
                         {
                             ////write updater .exe to the RF Tools Files updates folder
-                            string localDir = fn;
-                            string localInstaller = localDir + "2018RFToolsWebUpdtr.exe";
+                            string localInstaller = updatesfolder + "2018RFToolsWebUpdtr.exe";
                             if (localInstaller.Contains("C:") == true)  //harddrive installation, write locally
                             {
                                 try
@@ -245,7 +232,7 @@ namespace Revit.GARRILOR
                                 }
                                 catch (Exception)
                                 {
-                                    localInstaller = localDir + "2018RFToolsWebUpdtr.exe";
+                                    localInstaller = updatesfolder + "2018RFToolsWebUpdtr.exe";
                                     System.IO.File.WriteAllBytes(localInstaller, Ribbon.Properties.Resources._2018DaltaZa);
                                 }
                             }
@@ -253,24 +240,18 @@ namespace Revit.GARRILOR
                             ////End CopyInstallerFiles
 
                             ////force updates close run installer
-                            string originalSessionFilePath = System.Reflection.Assembly.GetExecutingAssembly().Location.Replace("2018Ribbon.dll", "2018Ribbon.dll");
-                            bool originalSessionFileLocked = false;
-
                             ////start update process
                             System.Diagnostics.ProcessStartInfo startInfo = new System.Diagnostics.ProcessStartInfo();
                             startInfo.UseShellExecute = true;
                             startInfo.FileName = localInstaller;
-                            if (originalSessionFileLocked == false)  //false when file is not locked
+                            try
                             {
-                                try
-                                {
-                                    System.Diagnostics.Process.Start(startInfo);
-                                }
-                                catch (Exception)
-                                {
-                                    startInfo.Verb = "";
-                                    System.Diagnostics.Process.Start(startInfo);
-                                }
+                                System.Diagnostics.Process.Start(startInfo);
+                            }
+                            catch (Exception)
+                            {
+                                startInfo.Verb = "";
+                                System.Diagnostics.Process.Start(startInfo);
                             }
                         }
                         catch (Exception exe)
@@ -286,11 +267,11 @@ namespace Revit.GARRILOR
                     }
                     else ////if user says that they do not want to update, save the date and ask not to ask again 
                     {
-                        System.Windows.Forms.DialogResult dialogResult664 = System.Windows.Forms.MessageBox.Show("Would you like to skip this update?  You will not be reminded until a newer version is available.", "RF Tools Update", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question,
+                        System.Windows.Forms.DialogResult skipAnswer = System.Windows.Forms.MessageBox.Show("Would you like to skip this update?  You will not be reminded until a newer version is available.", "RF Tools Update", System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question,
                         System.Windows.Forms.MessageBoxDefaultButton.Button1);
-                        if (dialogResult664 == System.Windows.Forms.DialogResult.Yes)
+                        if (skipAnswer == System.Windows.Forms.DialogResult.Yes)
                         {
-                            FileRoutines.WriteorCreateValueAndIni(sfp, "2018UpdateVersionToSkip", webtempcodeupdatestr);
+                            FileRoutines.WriteorCreateValueAndIni(settingsinipath, "2018UpdateVersionToSkip", webversionsstr);
                             System.Windows.Forms.MessageBox.Show("Skipped.  Use the Get Updates button at any time to manually update.  You can also download the latest .exe installer from www.zenvarexprojects.com to receive the latest features.", "RF Tools Update Skipped");
                         }
                     }
@@ -315,16 +296,10 @@ namespace Revit.GARRILOR
             {
                 ////special case for custom tabs
                 bool GarnetraCustomTabs = false;
-                bool HelpCompiledFile = false;
+                bool HelpCompiledFile = true;
 
-                GarnetraCustomTabs = false;
-                HelpCompiledFile = true;
-
-                string settingsIniFullName = null;
-                string docpath = null;
-                docpath = System.Environment.GetFolderPath(Environment.SpecialFolder.Personal);
-                string RFToolsFilesPath = null;
-                RFToolsFilesPath = docpath + "\\RFTools Files\\";
+                string docpath = System.Environment.GetFolderPath(Environment.SpecialFolder.Personal);
+                string RFToolsFilesPath = docpath + "\\RFTools Files\\";
 
                 try
                 {
@@ -334,7 +309,7 @@ namespace Revit.GARRILOR
                 {
                 }
 
-                settingsIniFullName = RFToolsFilesPath + "RFSettings.ini";
+                string settingsIniFullName = RFToolsFilesPath + "RFSettings.ini";
 
                 //check if using custom settings
                 if (GARRILORRibbon.ReadValueFromIni("UseNetworkSettings", settingsIniFullName).ToLower() == "true")
@@ -528,8 +503,7 @@ namespace Revit.GARRILOR
                 {
                     //use updated bridge library if one has been downloaded
                     docpath = System.Environment.GetFolderPath(Environment.SpecialFolder.Personal);
-                    string updatedBridgePath = null;
-                    updatedBridgePath = docpath + "\\RFTools Files\\Updates\\2018UpdatedLibraries\\2018Bridge.dll";
+                    string updatedBridgePath = docpath + "\\RFTools Files\\Updates\\2018UpdatedLibraries\\2018Bridge.dll";
                     if (File.Exists(updatedBridgePath))
                     {
                         dllAddInPath = updatedBridgePath;
@@ -539,8 +513,7 @@ namespace Revit.GARRILOR
                 application.CreateRibbonTab(toolbarNameStr);
 
                 //create shared ribbon panel
-                string sharedPanelName = null;
-                sharedPanelName = "Shared Tools";
+                string sharedPanelName = "Shared Tools";
                 RibbonPanel sharedPanel = null;
                 if (showRayCastTools | showZoomSelection | showOpenCADLink | showOpenProjectFolderTool | showDraftXLTool | showParameterLinker | showSchedulerTool | showSectionBox | showParameterTransformer | showElementTagTool | showProjectSetup | showExportRVTNWCTool)
                 {
@@ -579,55 +552,55 @@ namespace Revit.GARRILOR
                 if (showSectionBox)
                 {
                     //3D Sections
-                    PulldownButtonData pullButtonData1 = new PulldownButtonData("3DViews", "3D Sections");
-                    pullButtonData1.ToolTip = "Create custom 3D section boxes for coordination";
-                    pullButtonData1.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
-                    pullButtonData1.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
+                    PulldownButtonData sectionsPullButtonData = new PulldownButtonData("3DViews", "3D Sections");
+                    sectionsPullButtonData.ToolTip = "Create custom 3D section boxes for coordination";
+                    sectionsPullButtonData.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
+                    sectionsPullButtonData.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
                     if (HelpCompiledFile == true)
-                        pullButtonData1.SetContextualHelp(contextHelp);
-                    PulldownButton pullButton1 = sharedPanel.AddItem(pullButtonData1) as PulldownButton;
+                        sectionsPullButtonData.SetContextualHelp(contextHelp);
+                    PulldownButton sectionsPullButton = sharedPanel.AddItem(sectionsPullButtonData) as PulldownButton;
 
-                    PushButton pushButton1 = pullButton1.AddPushButton(new PushButtonData("3DBox", "Draw Box", dllAddInPath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBox"));
-                    pushButton1.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection";
-                    pushButton1.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
-                    pushButton1.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
+                    PushButton drawBoxButton = sectionsPullButton.AddPushButton(new PushButtonData("3DBox", "Draw Box", dllAddInPath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBox"));
+                    drawBoxButton.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection";
+                    drawBoxButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
+                    drawBoxButton.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
                     if (HelpCompiledFile == true)
-                        pushButton1.SetContextualHelp(contextHelp);
+                        drawBoxButton.SetContextualHelp(contextHelp);
 
-                    PushButton pushButton1B = pullButton1.AddPushButton(new PushButtonData("3DBoxShowCutPlane", "Draw Box (Show Cut Plane)", dllAddInPath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBoxShowCutPlane"));
-                    pushButton1B.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection based on the current view range.  Show the cut plane of the current view range.";
-                    pushButton1B.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
-                    pushButton1B.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
+                    PushButton drawBoxCutPlaneButton = sectionsPullButton.AddPushButton(new PushButtonData("3DBoxShowCutPlane", "Draw Box (Show Cut Plane)", dllAddInPath, "Revit.GARRILOR.UpdateCreate3DViewsDrawBoxShowCutPlane"));
+                    drawBoxCutPlaneButton.ToolTip = "Draw a rectangle to create a 3D Section Box of your selection based on the current view range.  Show the cut plane of the current view range.";
+                    drawBoxCutPlaneButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
+                    drawBoxCutPlaneButton.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
                     if (HelpCompiledFile == true)
-                        pushButton1B.SetContextualHelp(contextHelp);
+                        drawBoxCutPlaneButton.SetContextualHelp(contextHelp);
 
-                    PushButton pushButton2 = pullButton1.AddPushButton(new PushButtonData("SelectedItems", "Selected Items", dllAddInPath, "Revit.GARRILOR.UpdateCreate3DViewsSelectedItems"));
-                    pushButton2.ToolTip = "Create a 3D Section Box around your selected items";
-                    pushButton2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
-                    pushButton2.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
+                    PushButton selectedItemsButton = sectionsPullButton.AddPushButton(new PushButtonData("SelectedItems", "Selected Items", dllAddInPath, "Revit.GARRILOR.UpdateCreate3DViewsSelectedItems"));
+                    selectedItemsButton.ToolTip = "Create a 3D Section Box around your selected items";
+                    selectedItemsButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.SectionBox32);
+                    selectedItemsButton.Image = LoadBitmap(Ribbon.Properties.Resources.SectionBox16);
                     if (HelpCompiledFile == true)
-                        pushButton2.SetContextualHelp(contextHelp);
+                        selectedItemsButton.SetContextualHelp(contextHelp);
 
-                    PushButton pushButton3 = pullButton1.AddPushButton(new PushButtonData("3DLevelOnly", "Current Level", dllAddInPath, "Revit.GARRILOR.UpdateCreate3DViewsLevelOnly"));
-                    pushButton3.ToolTip = "Create a new 3D View for the current level";
-                    pushButton3.LargeImage = LoadBitmap(Ribbon.Properties.Resources.FloorPlan3D32);
-                    pushButton3.Image = LoadBitmap(Ribbon.Properties.Resources.FloorPlan3D16);
+                    PushButton levelOnlyButton = sectionsPullButton.AddPushButton(new PushButtonData("3DLevelOnly", "Current Level", dllAddInPath, "Revit.GARRILOR.UpdateCreate3DViewsLevelOnly"));
+                    levelOnlyButton.ToolTip = "Create a new 3D View for the current level";
+                    levelOnlyButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.FloorPlan3D32);
+                    levelOnlyButton.Image = LoadBitmap(Ribbon.Properties.Resources.FloorPlan3D16);
                     if (HelpCompiledFile == true)
-                        pushButton3.SetContextualHelp(contextHelp);
+                        levelOnlyButton.SetContextualHelp(contextHelp);
 
-                    PushButton pushButton4 = pullButton1.AddPushButton(new PushButtonData("3DCeiling", "Current Level Ceiling", dllAddInPath, "Revit.GARRILOR.UpdateCreate3DViewsCeiling"));
-                    pushButton4.ToolTip = "Create a new 3D View for the ceiling space of the current level (Use tool in 3D view or other non-plan view to create for all levels)";
-                    pushButton4.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CeilingSlice32);
-                    pushButton4.Image = LoadBitmap(Ribbon.Properties.Resources.CeilingSlice16);
+                    PushButton levelCeilingButton = sectionsPullButton.AddPushButton(new PushButtonData("3DCeiling", "Current Level Ceiling", dllAddInPath, "Revit.GARRILOR.UpdateCreate3DViewsCeiling"));
+                    levelCeilingButton.ToolTip = "Create a new 3D View for the ceiling space of the current level (Use tool in 3D view or other non-plan view to create for all levels)";
+                    levelCeilingButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CeilingSlice32);
+                    levelCeilingButton.Image = LoadBitmap(Ribbon.Properties.Resources.CeilingSlice16);
                     if (HelpCompiledFile == true)
-                        pushButton4.SetContextualHelp(contextHelp);
+                        levelCeilingButton.SetContextualHelp(contextHelp);
 
-                    PushButton pushButton5 = pullButton1.AddPushButton(new PushButtonData("3DLevels", "All Levels", dllAddInPath, "Revit.GARRILOR.UpdateCreate3DViews"));
-                    pushButton5.ToolTip = "Create a new 3D View for each level in the project";
-                    pushButton5.LargeImage = LoadBitmap(Ribbon.Properties.Resources.LevelSlice32);
-                    pushButton5.Image = LoadBitmap(Ribbon.Properties.Resources.LevelSlice16);
+                    PushButton allLevelsButton = sectionsPullButton.AddPushButton(new PushButtonData("3DLevels", "All Levels", dllAddInPath, "Revit.GARRILOR.UpdateCreate3DViews"));
+                    allLevelsButton.ToolTip = "Create a new 3D View for each level in the project";
+                    allLevelsButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.LevelSlice32);
+                    allLevelsButton.Image = LoadBitmap(Ribbon.Properties.Resources.LevelSlice16);
                     if (HelpCompiledFile == true)
-                        pushButton5.SetContextualHelp(contextHelp);
+                        allLevelsButton.SetContextualHelp(contextHelp);
                 }
 
                 if (showSchedulerTool)
@@ -639,7 +612,7 @@ namespace Revit.GARRILOR
                     psButtonData.ToolTip = "Import, export, and transfer Shared Parameters between projects, families, and Shared Parameter Files.";
                     if (HelpCompiledFile == true)
                         psButtonData.SetContextualHelp(contextHelp);
-                    PushButton psButton = sharedPanel.AddItem(psButtonData) as PushButton;
+                    sharedPanel.AddItem(psButtonData);
                 }
 
                 if (showProjectSetup)
@@ -651,7 +624,7 @@ namespace Revit.GARRILOR
                     uvsButtonData.LargeImage = LoadBitmap(Ribbon.Properties.Resources.ProjectSetup32);
                     if (HelpCompiledFile == true)
                         uvsButtonData.SetContextualHelp(contextHelp);
-                    PushButton uvsButton = sharedPanel.AddItem(uvsButtonData) as PushButton;
+                    sharedPanel.AddItem(uvsButtonData);
                 }
 
                 if (showParameterLinker)
@@ -663,7 +636,7 @@ namespace Revit.GARRILOR
                     plButtonData.LargeImage = LoadBitmap(Ribbon.Properties.Resources.Parameter_Linker32);
                     if (HelpCompiledFile == true)
                         plButtonData.SetContextualHelp(contextHelp);
-                    PushButton plButton = sharedPanel.AddItem(plButtonData) as PushButton;
+                    sharedPanel.AddItem(plButtonData);
                 }
 
                 if (showDraftXLTool)
@@ -675,7 +648,7 @@ namespace Revit.GARRILOR
                     dxlButtonData.LargeImage = LoadBitmap(Ribbon.Properties.Resources.DraftXL32);
                     if (HelpCompiledFile == true)
                         dxlButtonData.SetContextualHelp(contextHelp);
-                    PushButton dxlButton = sharedPanel.AddItem(dxlButtonData) as PushButton;
+                    sharedPanel.AddItem(dxlButtonData);
                 }
 
                 if (showElementTagTool)
@@ -687,19 +660,19 @@ namespace Revit.GARRILOR
                     etButtonData.LargeImage = LoadBitmap(Ribbon.Properties.Resources.ElementTagger32);
                     if (HelpCompiledFile == true)
                         etButtonData.SetContextualHelp(contextHelp);
-                    PushButton etButton = sharedPanel.AddItem(etButtonData) as PushButton;
+                    sharedPanel.AddItem(etButtonData);
                 }
 
                 if (showOpenProjectFolderTool)
                 {
                     //OpenProjectFolder 
-                    PushButtonData openprojectfolederButtonData = new PushButtonData("OpenProjectFolder", "Project\nFolder", dllAddInPath, "Revit.GARRILOR.UpdateOpenProjectFolder");
-                    openprojectfolederButtonData.ToolTip = "Open Project Folder";
-                    openprojectfolederButtonData.Image = LoadBitmap(Ribbon.Properties.Resources.folder16);
-                    openprojectfolederButtonData.LargeImage = LoadBitmap(Ribbon.Properties.Resources.folder32);
+                    PushButtonData openProjectFolderButtonData = new PushButtonData("OpenProjectFolder", "Project\nFolder", dllAddInPath, "Revit.GARRILOR.UpdateOpenProjectFolder");
+                    openProjectFolderButtonData.ToolTip = "Open Project Folder";
+                    openProjectFolderButtonData.Image = LoadBitmap(Ribbon.Properties.Resources.folder16);
+                    openProjectFolderButtonData.LargeImage = LoadBitmap(Ribbon.Properties.Resources.folder32);
                     if (HelpCompiledFile == true)
-                        openprojectfolederButtonData.SetContextualHelp(contextHelp);
-                    PushButton openprojectfolederButton = sharedPanel.AddItem(openprojectfolederButtonData) as PushButton;
+                        openProjectFolderButtonData.SetContextualHelp(contextHelp);
+                    sharedPanel.AddItem(openProjectFolderButtonData);
                 }
 
                 if (showExportRVTNWCTool)
@@ -711,7 +684,7 @@ namespace Revit.GARRILOR
                     exportButtonData.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RvtExport32);
                     if (HelpCompiledFile == true)
                         exportButtonData.SetContextualHelp(contextHelp);
-                    PushButton exportButton = sharedPanel.AddItem(exportButtonData) as PushButton;
+                    sharedPanel.AddItem(exportButtonData);
                 }
 
                 if (showRayCastTools | showZoomSelection | showOpenCADLink)
@@ -745,17 +718,14 @@ namespace Revit.GARRILOR
                     if (showRayCastTools == true && showZoomSelection == true && showOpenCADLink == true)
                     {
                         //stack all items
-                        IList<RibbonItem> itemsStacked1A = sharedPanel.AddStackedItems(rayCastPullButtonData, zoomSelectPushButtonData, openCADLinkPushButtonData);
-                        rayCastPullButton = itemsStacked1A[0] as PulldownButton;
-                        PushButton zoomSelectPushButton = itemsStacked1A[1] as PushButton;
-                        PushButton openCADLinkPushButton = itemsStacked1A[2] as PushButton;
+                        IList<RibbonItem> rayCastStackedItems = sharedPanel.AddStackedItems(rayCastPullButtonData, zoomSelectPushButtonData, openCADLinkPushButtonData);
+                        rayCastPullButton = rayCastStackedItems[0] as PulldownButton;
                     }
                     else if (showRayCastTools == true && showZoomSelection == true & showOpenCADLink == false)
                     {
                         //stack two items
-                        IList<RibbonItem> itemsStacked1A = sharedPanel.AddStackedItems(rayCastPullButtonData, zoomSelectPushButtonData);
-                        rayCastPullButton = itemsStacked1A[0] as PulldownButton;
-                        PushButton zoomSelectPushButton = itemsStacked1A[1] as PushButton;
+                        IList<RibbonItem> rayCastStackedItems = sharedPanel.AddStackedItems(rayCastPullButtonData, zoomSelectPushButtonData);
+                        rayCastPullButton = rayCastStackedItems[0] as PulldownButton;
                     }
                     else if (showRayCastTools == true && showZoomSelection == false && showOpenCADLink == false)
                     {
@@ -765,26 +735,23 @@ namespace Revit.GARRILOR
                     else if (showRayCastTools == true && showZoomSelection == false && showOpenCADLink == true)
                     {
                         //stack two items
-                        IList<RibbonItem> itemsStacked1A = sharedPanel.AddStackedItems(rayCastPullButtonData, openCADLinkPushButtonData);
-                        rayCastPullButton = itemsStacked1A[0] as PulldownButton;
-                        PushButton openCADLinkPushButton = itemsStacked1A[1] as PushButton;
+                        IList<RibbonItem> rayCastStackedItems = sharedPanel.AddStackedItems(rayCastPullButtonData, openCADLinkPushButtonData);
+                        rayCastPullButton = rayCastStackedItems[0] as PulldownButton;
                     }
                     else if (showRayCastTools == false && showZoomSelection == true && showOpenCADLink == true)
                     {
                         //stack two items
-                        IList<RibbonItem> itemsStacked1A = sharedPanel.AddStackedItems(zoomSelectPushButtonData, openCADLinkPushButtonData);
-                        PushButton zoomSelectPushButton = itemsStacked1A[0] as PushButton;
-                        PushButton openCADLinkPushButton = itemsStacked1A[1] as PushButton;
+                        sharedPanel.AddStackedItems(zoomSelectPushButtonData, openCADLinkPushButtonData);
                     }
                     else if (showRayCastTools == false && showZoomSelection == true && showOpenCADLink == false)
                     {
                         //single item only
-                        PushButton zoomSelectPushButton = sharedPanel.AddItem(zoomSelectPushButtonData) as PushButton;
+                        sharedPanel.AddItem(zoomSelectPushButtonData);
                     }
                     else if (showRayCastTools == false && showZoomSelection == false && showOpenCADLink == true)
                     {
                         //single item only
-                        PushButton openCADLinkPushButton = sharedPanel.AddItem(openCADLinkPushButtonData) as PushButton;
+                        sharedPanel.AddItem(openCADLinkPushButtonData);
                     }
                     else
                     {
@@ -793,100 +760,99 @@ namespace Revit.GARRILOR
 
                     if (showRayCastTools)
                     {
-                        PushButton move1A1 = rayCastPullButton.AddPushButton(new PushButtonData("RayCastMoveDown", "Ray Cast Move - Down", dllAddInPath, "Revit.GARRILOR.UpdateRaytraceMoveDown"));
-                        move1A1.ToolTip = "Move element down to nearest surface (e.g. Roof or Site Topography).  Note: Some constraints or family editor templates used may prevent elements from moving.";
-                        move1A1.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveDown32red);
-                        move1A1.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveDown16red);
+                        PushButton moveDownButton = rayCastPullButton.AddPushButton(new PushButtonData("RayCastMoveDown", "Ray Cast Move - Down", dllAddInPath, "Revit.GARRILOR.UpdateRaytraceMoveDown"));
+                        moveDownButton.ToolTip = "Move element down to nearest surface (e.g. Roof or Site Topography).  Note: Some constraints or family editor templates used may prevent elements from moving.";
+                        moveDownButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveDown32red);
+                        moveDownButton.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveDown16red);
                         if (HelpCompiledFile == true)
-                            move1A1.SetContextualHelp(contextHelp);
+                            moveDownButton.SetContextualHelp(contextHelp);
 
-                        PushButton move1A2 = rayCastPullButton.AddPushButton(new PushButtonData("RayCasteMoveUp", "Ray Cast Move - Up", dllAddInPath, "Revit.GARRILOR.UpdateRaytraceMoveUp"));
-                        move1A2.ToolTip = "Move element up to nearest surface (e.g. Ceiling or Floor).  Note: Some constraints or family editor templates used may prevent elements from moving.";
-                        move1A2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveUp32red);
-                        move1A2.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveUp16red);
+                        PushButton moveUpButton = rayCastPullButton.AddPushButton(new PushButtonData("RayCasteMoveUp", "Ray Cast Move - Up", dllAddInPath, "Revit.GARRILOR.UpdateRaytraceMoveUp"));
+                        moveUpButton.ToolTip = "Move element up to nearest surface (e.g. Ceiling or Floor).  Note: Some constraints or family editor templates used may prevent elements from moving.";
+                        moveUpButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveUp32red);
+                        moveUpButton.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveUp16red);
                         if (HelpCompiledFile == true)
-                            move1A2.SetContextualHelp(contextHelp);
+                            moveUpButton.SetContextualHelp(contextHelp);
 
-                        PushButton move1B = rayCastPullButton.AddPushButton(new PushButtonData("RayCastMoveToClosestWall", "Ray Cast Move - Closest Wall", dllAddInPath, "Revit.GARRILOR.UpdateRaytraceMoveToClosestWall"));
-                        move1B.ToolTip = "Move element to nearest wall.";
-                        move1B.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveLeftRight32);
-                        move1B.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveLeftRight16);
+                        PushButton moveToClosestWallButton = rayCastPullButton.AddPushButton(new PushButtonData("RayCastMoveToClosestWall", "Ray Cast Move - Closest Wall", dllAddInPath, "Revit.GARRILOR.UpdateRaytraceMoveToClosestWall"));
+                        moveToClosestWallButton.ToolTip = "Move element to nearest wall.";
+                        moveToClosestWallButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveLeftRight32);
+                        moveToClosestWallButton.Image = LoadBitmap(Ribbon.Properties.Resources.RaytraceMoveLeftRight16);
                         if (HelpCompiledFile == true)
-                            move1B.SetContextualHelp(contextHelp);
+                            moveToClosestWallButton.SetContextualHelp(contextHelp);
 
-                        PushButton move1C = rayCastPullButton.AddPushButton(new PushButtonData("RayCastElementCopy", "Ray Cast Element Copy: Windows", dllAddInPath, "Revit.GARRILOR.UpdateRaytraceCopyWindows"));
-                        move1C.ToolTip = "Energy Modeling Tool: Copy windows from linked model to walls in current model.";
-                        move1C.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CopyWindows32);
-                        move1C.Image = LoadBitmap(Ribbon.Properties.Resources.CopyWindows16);
+                        PushButton copyWindowsButton = rayCastPullButton.AddPushButton(new PushButtonData("RayCastElementCopy", "Ray Cast Element Copy: Windows", dllAddInPath, "Revit.GARRILOR.UpdateRaytraceCopyWindows"));
+                        copyWindowsButton.ToolTip = "Energy Modeling Tool: Copy windows from linked model to walls in current model.";
+                        copyWindowsButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CopyWindows32);
+                        copyWindowsButton.Image = LoadBitmap(Ribbon.Properties.Resources.CopyWindows16);
                         if (HelpCompiledFile == true)
-                            move1C.SetContextualHelp(contextHelp);
+                            copyWindowsButton.SetContextualHelp(contextHelp);
                     }
                 }
 
                 //create new ribbon panel
-                string sharedPanel2Name = null;
-                sharedPanel2Name = "MEP Tools";
-                RibbonPanel sharedPanel2 = null;
+                string mepPanelName = "MEP Tools";
+                RibbonPanel mepPanel = null;
                 if (showCircuitTools | showFreeMove | showSpaceZoneTools)
                 {
-                    sharedPanel2 = application.CreateRibbonPanel(toolbarNameStr, sharedPanel2Name);
+                    mepPanel = application.CreateRibbonPanel(toolbarNameStr, mepPanelName);
                 }
 
                 if (showCircuitTools | showFreeMove | showSpaceZoneTools)
                 {
                     //Circuiting Tools
-                    PulldownButtonData partr2 = new PulldownButtonData("Circuiting", "Circuiting");
-                    partr2.ToolTip = "Circuiting Tools";
-                    partr2.Image = LoadBitmap(Ribbon.Properties.Resources.CktMove16);
-                    partr2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CktMove32);
+                    PulldownButtonData circuitingPullButtonData = new PulldownButtonData("Circuiting", "Circuiting");
+                    circuitingPullButtonData.ToolTip = "Circuiting Tools";
+                    circuitingPullButtonData.Image = LoadBitmap(Ribbon.Properties.Resources.CktMove16);
+                    circuitingPullButtonData.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CktMove32);
                     if (HelpCompiledFile == true)
-                        partr2.SetContextualHelp(contextHelp);
+                        circuitingPullButtonData.SetContextualHelp(contextHelp);
 
-                    PushButtonData fmttr2 = new PushButtonData("FreeMove", "Free Move", dllAddInPath, "Revit.GARRILOR.UpdateFreeMove");
-                    fmttr2.ToolTip = "Move elements freely without losing circuit information.  NOTE: Certain constraints set within the family editor may prevent some types of elements from being moved away from their host.";
-                    fmttr2.Image = LoadBitmap(Ribbon.Properties.Resources.move16);
-                    fmttr2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.move32);
+                    PushButtonData freeMoveButtonData = new PushButtonData("FreeMove", "Free Move", dllAddInPath, "Revit.GARRILOR.UpdateFreeMove");
+                    freeMoveButtonData.ToolTip = "Move elements freely without losing circuit information.  NOTE: Certain constraints set within the family editor may prevent some types of elements from being moved away from their host.";
+                    freeMoveButtonData.Image = LoadBitmap(Ribbon.Properties.Resources.move16);
+                    freeMoveButtonData.LargeImage = LoadBitmap(Ribbon.Properties.Resources.move32);
                     if (HelpCompiledFile == true)
-                        fmttr2.SetContextualHelp(contextHelp);
+                        freeMoveButtonData.SetContextualHelp(contextHelp);
 
-                    PushButtonData szonetr2 = new PushButtonData("SpaceAndZoneTools", "Space And Zone Tools", dllAddInPath, "Revit.GARRILOR.UpdateSpaceAndZoneTools");
-                    szonetr2.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
-                    szonetr2.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RFLogo32);
-                    szonetr2.ToolTip = "Tools for creating and naming spaces and zones.";
+                    PushButtonData spaceZoneButtonData = new PushButtonData("SpaceAndZoneTools", "Space And Zone Tools", dllAddInPath, "Revit.GARRILOR.UpdateSpaceAndZoneTools");
+                    spaceZoneButtonData.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
+                    spaceZoneButtonData.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RFLogo32);
+                    spaceZoneButtonData.ToolTip = "Tools for creating and naming spaces and zones.";
                     if (HelpCompiledFile == true)
-                        szonetr2.SetContextualHelp(contextHelp);
+                        spaceZoneButtonData.SetContextualHelp(contextHelp);
 
-                    PulldownButton partoggle2 = null;
+                    PulldownButton circuitingPullButton = null;
                     if (showCircuitTools == true && showFreeMove == true && showSpaceZoneTools == true)
                     {
-                        IList<RibbonItem> itemsStacked3 = sharedPanel2.AddStackedItems(partr2, fmttr2, szonetr2);
-                        partoggle2 = itemsStacked3[0] as PulldownButton;
+                        IList<RibbonItem> mepStackedItems = mepPanel.AddStackedItems(circuitingPullButtonData, freeMoveButtonData, spaceZoneButtonData);
+                        circuitingPullButton = mepStackedItems[0] as PulldownButton;
                     }
                     else if (showCircuitTools == true && showFreeMove == true && showSpaceZoneTools == false)
                     {
-                        IList<RibbonItem> itemsStacked3 = sharedPanel2.AddStackedItems(partr2, fmttr2);
-                        partoggle2 = itemsStacked3[0] as PulldownButton;
+                        IList<RibbonItem> mepStackedItems = mepPanel.AddStackedItems(circuitingPullButtonData, freeMoveButtonData);
+                        circuitingPullButton = mepStackedItems[0] as PulldownButton;
                     }
                     else if (showCircuitTools == true && showFreeMove == false && showSpaceZoneTools == false)
                     {
-                        partoggle2 = sharedPanel2.AddItem(partr2) as PulldownButton;
+                        circuitingPullButton = mepPanel.AddItem(circuitingPullButtonData) as PulldownButton;
                     }
                     else if (showCircuitTools == true && showFreeMove == false && showSpaceZoneTools == true)
                     {
-                        IList<RibbonItem> itemsStacked3 = sharedPanel2.AddStackedItems(partr2, szonetr2);
-                        partoggle2 = itemsStacked3[0] as PulldownButton;
+                        IList<RibbonItem> mepStackedItems = mepPanel.AddStackedItems(circuitingPullButtonData, spaceZoneButtonData);
+                        circuitingPullButton = mepStackedItems[0] as PulldownButton;
                     }
                     else if (showCircuitTools == false && showFreeMove == true && showSpaceZoneTools == true)
                     {
-                        IList<RibbonItem> itemsStacked3 = sharedPanel2.AddStackedItems(fmttr2, szonetr2);
+                        mepPanel.AddStackedItems(freeMoveButtonData, spaceZoneButtonData);
                     }
                     else if (showCircuitTools == false && showFreeMove == true && showSpaceZoneTools == false)
                     {
-                        PushButton fmttoggle6 = sharedPanel2.AddItem(fmttr2) as PushButton;
+                        mepPanel.AddItem(freeMoveButtonData);
                     }
                     else if (showCircuitTools == false && showFreeMove == false && showSpaceZoneTools == true)
                     {
-                        PushButton szonetoggle6 = sharedPanel2.AddItem(szonetr2) as PushButton;
+                        mepPanel.AddItem(spaceZoneButtonData);
                     }
                     else
                     {
@@ -895,28 +861,28 @@ namespace Revit.GARRILOR
 
                     if (showCircuitTools == true)
                     {
-                        PushButton partog6 = partoggle2.AddPushButton(new PushButtonData("RemoveFromCkt", "Remove From Circuit", dllAddInPath, "Revit.GARRILOR.UpdateRemoveFromCkt"));
-                        partog6.ToolTip = "Remove selected elements from circuits";
-                        partog6.Image = LoadBitmap(Ribbon.Properties.Resources.Disconnect16);
-                        partog6.LargeImage = LoadBitmap(Ribbon.Properties.Resources.Disconnect32);
+                        PushButton removeFromCktButton = circuitingPullButton.AddPushButton(new PushButtonData("RemoveFromCkt", "Remove From Circuit", dllAddInPath, "Revit.GARRILOR.UpdateRemoveFromCkt"));
+                        removeFromCktButton.ToolTip = "Remove selected elements from circuits";
+                        removeFromCktButton.Image = LoadBitmap(Ribbon.Properties.Resources.Disconnect16);
+                        removeFromCktButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.Disconnect32);
                         if (HelpCompiledFile == true)
-                            partog6.SetContextualHelp(contextHelp);
+                            removeFromCktButton.SetContextualHelp(contextHelp);
 
-                        PushButton mrgtoggle6 = partoggle2.AddPushButton(new PushButtonData("MergeCkts", "Merge/Move Circuits", dllAddInPath, "Revit.GARRILOR.UpdateMergeCkts"));
-                        mrgtoggle6.ToolTip = "Merge selected circuits or move all circuits to a new panel";
-                        mrgtoggle6.Image = LoadBitmap(Ribbon.Properties.Resources.CktMove16);
-                        mrgtoggle6.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CktMove32);
+                        PushButton mergeCktsButton = circuitingPullButton.AddPushButton(new PushButtonData("MergeCkts", "Merge/Move Circuits", dllAddInPath, "Revit.GARRILOR.UpdateMergeCkts"));
+                        mergeCktsButton.ToolTip = "Merge selected circuits or move all circuits to a new panel";
+                        mergeCktsButton.Image = LoadBitmap(Ribbon.Properties.Resources.CktMove16);
+                        mergeCktsButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.CktMove32);
                         if (HelpCompiledFile == true)
-                            mrgtoggle6.SetContextualHelp(contextHelp);
+                            mergeCktsButton.SetContextualHelp(contextHelp);
 
-                        PushButton cktRenameRatingToggle = partoggle2.AddPushButton(new PushButtonData("CktNameAndRating", "SPARE Rating/Rename", dllAddInPath, "Revit.GARRILOR.UpdateCktNameAndRating"));
+                        PushButton cktRenameRatingToggle = circuitingPullButton.AddPushButton(new PushButtonData("CktNameAndRating", "SPARE Rating/Rename", dllAddInPath, "Revit.GARRILOR.UpdateCktNameAndRating"));
                         cktRenameRatingToggle.ToolTip = "Capitalize SPARE and SPACE names in schedules and set default breaker rating to 20A.";
                         cktRenameRatingToggle.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
                         cktRenameRatingToggle.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RFLogo32);
                         if (HelpCompiledFile == true)
                             cktRenameRatingToggle.SetContextualHelp(contextHelp);
 
-                        PushButton cktHomeRunCreatorToggle = partoggle2.AddPushButton(new PushButtonData("CreateHomeRuns", "Create Home Runs", dllAddInPath, "Revit.GARRILOR.UpdateHomeRunCreator"));
+                        PushButton cktHomeRunCreatorToggle = circuitingPullButton.AddPushButton(new PushButtonData("CreateHomeRuns", "Create Home Runs", dllAddInPath, "Revit.GARRILOR.UpdateHomeRunCreator"));
                         cktHomeRunCreatorToggle.ToolTip = "Create a home run for each circuit in the view.";
                         cktHomeRunCreatorToggle.Image = LoadBitmap(Ribbon.Properties.Resources.HomeRunCreate16);
                         cktHomeRunCreatorToggle.LargeImage = LoadBitmap(Ribbon.Properties.Resources.HomeRunCreate32);
@@ -935,58 +901,57 @@ namespace Revit.GARRILOR
                     if (showGetUpdatesButton)
                     {
                         //Updates
-                        PushButtonData tbuds1 = new PushButtonData("Updates", "Get Updates", System.Reflection.Assembly.GetExecutingAssembly().Location, "Revit.GARRILOR.ManualUpdatesCheck");
-                        PushButton tbud1 = settingsPanel.AddItem(tbuds1) as PushButton;
-                        tbud1.ToolTip = "Check for updates.";
-                        tbud1.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RF_Download32);
-                        tbud1.Image = LoadBitmap(Ribbon.Properties.Resources.RF_Download16);
-                        tbud1.SetContextualHelp(contextHelp);
+                        PushButtonData updatesButtonData = new PushButtonData("Updates", "Get Updates", System.Reflection.Assembly.GetExecutingAssembly().Location, "Revit.GARRILOR.ManualUpdatesCheck");
+                        PushButton updatesButton = settingsPanel.AddItem(updatesButtonData) as PushButton;
+                        updatesButton.ToolTip = "Check for updates.";
+                        updatesButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RF_Download32);
+                        updatesButton.Image = LoadBitmap(Ribbon.Properties.Resources.RF_Download16);
+                        updatesButton.SetContextualHelp(contextHelp);
                     }
 
                     //Customize Toolbar
-                    PushButtonData tbbc1 = new PushButtonData("Customize", "Customize\nToolbar", dllAddInPath, "Revit.GARRILOR.ConfigureToolbar");
-                    PushButton tbb1 = settingsPanel.AddItem(tbbc1) as PushButton;
-                    tbb1.ToolTip = "Show/Hide Tools and Buttons.";
-                    tbb1.LargeImage = LoadBitmap(Ribbon.Properties.Resources.Survey32);
-                    tbb1.Image = LoadBitmap(Ribbon.Properties.Resources.Survey16);
-                    tbb1.SetContextualHelp(contextHelp);
+                    PushButtonData customizeButtonData = new PushButtonData("Customize", "Customize\nToolbar", dllAddInPath, "Revit.GARRILOR.ConfigureToolbar");
+                    PushButton customizeButton = settingsPanel.AddItem(customizeButtonData) as PushButton;
+                    customizeButton.ToolTip = "Show/Hide Tools and Buttons.";
+                    customizeButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.Survey32);
+                    customizeButton.Image = LoadBitmap(Ribbon.Properties.Resources.Survey16);
+                    customizeButton.SetContextualHelp(contextHelp);
 
                     if (showLicensingButton)
                     {
                         //License 
-                        PushButtonData tbbl1 = new PushButtonData("License", "Licensing/\nActivation", dllAddInPath, "Revit.GARRILOR.UpdateLicenseInfo");
-                        PushButton tbbL1 = settingsPanel.AddItem(tbbl1) as PushButton;
-                        tbbL1.ToolTip = "View or activate your license information.";
-                        tbbL1.LargeImage = LoadBitmap(Ribbon.Properties.Resources.key32);
-                        tbbL1.Image = LoadBitmap(Ribbon.Properties.Resources.key16);
-                        tbbL1.SetContextualHelp(contextHelp);
+                        PushButtonData licenseButtonData = new PushButtonData("License", "Licensing/\nActivation", dllAddInPath, "Revit.GARRILOR.UpdateLicenseInfo");
+                        PushButton licenseButton = settingsPanel.AddItem(licenseButtonData) as PushButton;
+                        licenseButton.ToolTip = "View or activate your license information.";
+                        licenseButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.key32);
+                        licenseButton.Image = LoadBitmap(Ribbon.Properties.Resources.key16);
+                        licenseButton.SetContextualHelp(contextHelp);
                     }
 
                     //Documentation
-                    PushButtonData tbbd1 = new PushButtonData("Documentation", "Documentation", System.Reflection.Assembly.GetExecutingAssembly().Location, "Revit.GARRILOR.DocumentationOpen");
-                    PushButton tbbD1 = settingsPanel.AddItem(tbbd1) as PushButton;
-                    tbbD1.ToolTip = "Show/Hide Tools and Buttons.";
-                    tbbD1.LargeImage = LoadBitmap(Ribbon.Properties.Resources.book32);
-                    tbbD1.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
-                    tbbD1.SetContextualHelp(contextHelp);
+                    PushButtonData documentationButtonData = new PushButtonData("Documentation", "Documentation", System.Reflection.Assembly.GetExecutingAssembly().Location, "Revit.GARRILOR.DocumentationOpen");
+                    PushButton documentationButton = settingsPanel.AddItem(documentationButtonData) as PushButton;
+                    documentationButton.ToolTip = "Show/Hide Tools and Buttons.";
+                    documentationButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.book32);
+                    documentationButton.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
+                    documentationButton.SetContextualHelp(contextHelp);
 
                     if (System.Environment.UserDomainName.ToUpper().Contains("GARNETRA") == true)
                     {
                         if (System.Environment.UserName == "GARRILOR")
                         {
-                            PushButtonData tbbb1 = new PushButtonData("TestButton", "Test\nButton", dllAddInPath, "Revit.GARRILOR.UpdateOtherTool2");
-                            PushButton tbbB1 = settingsPanel.AddItem(tbbb1) as PushButton;
-                            tbbB1.ToolTip = "Caution: Only press if you know what you are doing.";
-                            tbbB1.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RFLogo32);
-                            tbbB1.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
-                            tbbB1.SetContextualHelp(contextHelp);
+                            PushButtonData testButtonData = new PushButtonData("TestButton", "Test\nButton", dllAddInPath, "Revit.GARRILOR.UpdateOtherTool2");
+                            PushButton testButton = settingsPanel.AddItem(testButtonData) as PushButton;
+                            testButton.ToolTip = "Caution: Only press if you know what you are doing.";
+                            testButton.LargeImage = LoadBitmap(Ribbon.Properties.Resources.RFLogo32);
+                            testButton.Image = LoadBitmap(Ribbon.Properties.Resources.RFLogo16);
+                            testButton.SetContextualHelp(contextHelp);
                         }
                     }
                 }
 
             }
         }
-        //End CreateGARRILORRibbon
 
         private BitmapSource LoadBitmap(System.Drawing.Bitmap source)
         {
@@ -1002,16 +967,14 @@ namespace Revit.GARRILOR
 
         public void CheckRibbonUpdates()
         {
-            DateTime createdlllastwritedate = new DateTime();
-            DateTime dlllastwritedate = new DateTime();
-            string sourcedllstr = null;
-            string destdllstr = null;
+            DateTime locallastwritedate = new DateTime();
+            DateTime networklastwritedate = new DateTime();
+            string localdllstr = null;
+            string networkdllstr = null;
             string appDataPathBase = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
             string rfinstalldir = appDataPathBase + "\\Autodesk\\Revit\\Addins\\2018\\ZenvarexToolsForRevit2018.bundle\\";
-            string revcreateinstaller = null;
-            revcreateinstaller = rfinstalldir + "Contents\\UpdateUI2018.exe";
-            string revinstaller = null;
-            revinstaller = "";
+            string localinstaller = rfinstalldir + "Contents\\UpdateUI2018.exe";
+            string networkinstaller = "";
             string iniPath = null;
             if (System.Environment.UserDomainName.ToUpper() == "GLUMACSH")
             {
@@ -1033,7 +996,7 @@ namespace Revit.GARRILOR
                 System.IO.FileStream fs = new System.IO.FileStream(iniPath, System.IO.FileMode.Open, System.IO.FileAccess.Read);
                 System.IO.StreamReader r = new System.IO.StreamReader(fs);
                 string line;
-                string pathrip = "";
+                string networkpath = "";
                 while ((line = r.ReadLine()) != null)
                 {
                     int linefind = line.IndexOf("[2018AddinsNetworkPath]=");
@@ -1042,19 +1005,19 @@ namespace Revit.GARRILOR
                     }
                     else
                     {
-                        pathrip = line.Substring(24);
-                        revinstaller = pathrip + "UpdateUI2018.exe";
+                        networkpath = line.Substring(24);
+                        networkinstaller = networkpath + "UpdateUI2018.exe";
                     }
                 }
                 r.Close();
-                if (File.Exists(revcreateinstaller) && File.Exists(revinstaller))
+                if (File.Exists(localinstaller) && File.Exists(networkinstaller))
                 {
-                    createdlllastwritedate = System.IO.File.GetLastWriteTime(revcreateinstaller);
-                    dlllastwritedate = System.IO.File.GetLastWriteTime(revinstaller);
-                    switch (DateTime.Compare(createdlllastwritedate, dlllastwritedate))
+                    locallastwritedate = System.IO.File.GetLastWriteTime(localinstaller);
+                    networklastwritedate = System.IO.File.GetLastWriteTime(networkinstaller);
+                    switch (DateTime.Compare(locallastwritedate, networklastwritedate))
                     {
                         case -1:
-                            System.IO.File.Copy(revinstaller, revcreateinstaller, true);
+                            System.IO.File.Copy(networkinstaller, localinstaller, true);
                             break;
                         case 1:
                             break;
@@ -1064,25 +1027,25 @@ namespace Revit.GARRILOR
                 }
                 else
                 {
-                    if (File.Exists(revinstaller))
+                    if (File.Exists(networkinstaller))
                     {
-                        System.IO.File.Copy(revinstaller, revcreateinstaller, true);
+                        System.IO.File.Copy(networkinstaller, localinstaller, true);
                     }
                 }
 
-                if (File.Exists(revcreateinstaller))
+                if (File.Exists(localinstaller))
                 {
-                    sourcedllstr = rfinstalldir + "Contents\\2018Ribbon.dll";
-                    destdllstr = pathrip + "2018Ribbon.dll";
-                    createdlllastwritedate = System.IO.File.GetLastWriteTime(sourcedllstr);
-                    if (File.Exists(destdllstr))
+                    localdllstr = rfinstalldir + "Contents\\2018Ribbon.dll";
+                    networkdllstr = networkpath + "2018Ribbon.dll";
+                    locallastwritedate = System.IO.File.GetLastWriteTime(localdllstr);
+                    if (File.Exists(networkdllstr))
                     {
-                        dlllastwritedate = System.IO.File.GetLastWriteTime(destdllstr);
-                        switch (DateTime.Compare(createdlllastwritedate, dlllastwritedate))
+                        networklastwritedate = System.IO.File.GetLastWriteTime(networkdllstr);
+                        switch (DateTime.Compare(locallastwritedate, networklastwritedate))
                         {
                             case -1:
                                 System.Diagnostics.Process program = new System.Diagnostics.Process();
-                                program.StartInfo.FileName = revcreateinstaller;
+                                program.StartInfo.FileName = localinstaller;
                                 program.Start();
                                 return;
                             case 1:
@@ -1091,17 +1054,17 @@ namespace Revit.GARRILOR
                                 break;
                         }
                     }
-                    sourcedllstr = rfinstalldir + "Contents\\2018Bridge.dll";
-                    destdllstr = pathrip + "2018Bridge.dll";
-                    createdlllastwritedate = System.IO.File.GetLastWriteTime(sourcedllstr);
-                    if (File.Exists(destdllstr))
+                    localdllstr = rfinstalldir + "Contents\\2018Bridge.dll";
+                    networkdllstr = networkpath + "2018Bridge.dll";
+                    locallastwritedate = System.IO.File.GetLastWriteTime(localdllstr);
+                    if (File.Exists(networkdllstr))
                     {
-                        dlllastwritedate = System.IO.File.GetLastWriteTime(destdllstr);
-                        switch (DateTime.Compare(createdlllastwritedate, dlllastwritedate))
+                        networklastwritedate = System.IO.File.GetLastWriteTime(networkdllstr);
+                        switch (DateTime.Compare(locallastwritedate, networklastwritedate))
                         {
                             case -1:
                                 System.Diagnostics.Process program = new System.Diagnostics.Process();
-                                program.StartInfo.FileName = revcreateinstaller;
+                                program.StartInfo.FileName = localinstaller;
                                 program.Start();
                                 break;
                             case 1:
@@ -1114,9 +1077,8 @@ namespace Revit.GARRILOR
             }
             else
             {
-                string iniPath2 = null;
-                iniPath2 = "C:\\Revit\\Common\\FilePaths.ini";
-                if (File.Exists(iniPath2))
+                string filePathsIniPath = "C:\\Revit\\Common\\FilePaths.ini";
+                if (File.Exists(filePathsIniPath))
                 {
                     System.IO.File.WriteAllText("C:\\Revit\\Common\\RFTools.ini", Ribbon.Properties.Resources.RFTools);
                 }
@@ -1146,51 +1108,42 @@ namespace Revit.GARRILOR
 
         public static string ReadValueFromIni(string ParameterName, string INIPathToRead)
         {
-            string functionReturnValue = null;
-            functionReturnValue = "";
+            string value = "";
 
             if (!string.IsNullOrEmpty(Microsoft.VisualBasic.FileSystem.Dir(INIPathToRead, Microsoft.VisualBasic.FileAttribute.Normal)))
             {
-                Array ar1 = null;
-                List<string> items1 = new List<string>();
-                ar1 = System.IO.File.ReadAllLines(INIPathToRead);
-                IEnumerable<string> strmassign1 = ar1 as IEnumerable<string>;
-                items1.AddRange(strmassign1);
-                Array.Clear(ar1, 0, ar1.Length);
+                List<string> settings = new List<string>();
+                string[] iniLines = System.IO.File.ReadAllLines(INIPathToRead);
+                settings.AddRange(iniLines);
+                Array.Clear(iniLines, 0, iniLines.Length);
                 int i = 0;
-
-                i = 0;
-                while (!(i > items1.Count - 1))
+                while (!(i > settings.Count - 1))
                 {
-                    if (Microsoft.VisualBasic.Strings.InStr(items1[i], "[" + ParameterName + "]=", Microsoft.VisualBasic.CompareMethod.Binary) > 0)
+                    if (Microsoft.VisualBasic.Strings.InStr(settings[i], "[" + ParameterName + "]=", Microsoft.VisualBasic.CompareMethod.Binary) > 0)
                     {
-                        functionReturnValue = Microsoft.VisualBasic.Strings.Mid(items1[i], Microsoft.VisualBasic.Strings.Len(ParameterName) + 4);
+                        value = Microsoft.VisualBasic.Strings.Mid(settings[i], Microsoft.VisualBasic.Strings.Len(ParameterName) + 4);
                         break;
                     }
                     i += 1;
                 }
             }
-            return functionReturnValue;
+            return value;
         }
 
         public static bool WriteorCreateValueAndIni(string IniFilePath, string ParameterName, string ValueToWrite)
         {
-            Array ar1 = null;
-            List<string> items1 = new List<string>();
+            string[] iniLines = null;
+            List<string> settings = new List<string>();
             if (File.Exists(IniFilePath))
             {
-                ar1 = System.IO.File.ReadAllLines(IniFilePath);
-                items1.AddRange(ar1 as IEnumerable<string>);
-                Array.Clear(ar1, 0, ar1.Length);
+                iniLines = System.IO.File.ReadAllLines(IniFilePath);
+                settings.AddRange(iniLines);
+                Array.Clear(iniLines, 0, iniLines.Length);
                 int i = 0;
-                int FindInHolding = 0;
-                FindInHolding = -1;
-                int HoldingCount = 0;
-                HoldingCount = 0;
-                i = 0;
-                while (!(i > items1.Count - 1))
+                int FindInHolding = -1;
+                while (!(i > settings.Count - 1))
                 {
-                    if (Microsoft.VisualBasic.Strings.InStr(items1[i], "[" + ParameterName + "]=", Microsoft.VisualBasic.CompareMethod.Text) > 0)
+                    if (Microsoft.VisualBasic.Strings.InStr(settings[i], "[" + ParameterName + "]=", Microsoft.VisualBasic.CompareMethod.Text) > 0)
                     {
                         FindInHolding = i;
                         break;
@@ -1199,25 +1152,21 @@ namespace Revit.GARRILOR
                 }
                 if (FindInHolding == -1)
                 {
-                    items1.Insert(items1.Count, "[" + ParameterName + "]=" + ValueToWrite);
+                    settings.Insert(settings.Count, "[" + ParameterName + "]=" + ValueToWrite);
                 }
                 else
                 {
-                    items1[FindInHolding] = "[" + ParameterName + "]=" + ValueToWrite;
+                    settings[FindInHolding] = "[" + ParameterName + "]=" + ValueToWrite;
                 }
-                ar1 = items1.ToArray();
-                IEnumerable<string> strmassign1 = null;
-                strmassign1 = ar1 as IEnumerable<string>;
-                System.IO.File.WriteAllLines(IniFilePath, strmassign1, Encoding.Unicode);
+                iniLines = settings.ToArray();
+                System.IO.File.WriteAllLines(IniFilePath, iniLines, Encoding.Unicode);
                 return true;
             }
             else
             {
-                items1.Add("[" + ParameterName + "]=" + ValueToWrite);
-                ar1 = items1.ToArray();
-                IEnumerable<string> strmassign3 = null;
-                strmassign3 = ar1 as IEnumerable<string>;
-                System.IO.File.WriteAllLines(IniFilePath, strmassign3, Encoding.Unicode);
+                settings.Add("[" + ParameterName + "]=" + ValueToWrite);
+                iniLines = settings.ToArray();
+                System.IO.File.WriteAllLines(IniFilePath, iniLines, Encoding.Unicode);
                 return true;
             }
         }
@@ -1225,4 +1174,3 @@ namespace Revit.GARRILOR
     }
 
 }
-//End Class
