@@ -42,13 +42,13 @@ namespace Revit.GARRILOR
         /// </summary>
         public static void WriteorCreateValueAndIni(string IniFilePath, string ParameterName, string ValueToWrite)
         {
-            Array FileArray;
+            string[] FileArray;
             List<string> IniFileInfo = new List<string>();
             if (File.Exists(IniFilePath))
             {
                 FileArray = File.ReadAllLines(IniFilePath);
 
-                IniFileInfo.AddRange(FileArray as ICollection<string>);
+                IniFileInfo.AddRange(FileArray);
                 Array.Clear(FileArray, 0, FileArray.Length);
 
 
@@ -76,18 +76,16 @@ namespace Revit.GARRILOR
                 FileArray = IniFileInfo.ToArray();
 
 
-                IEnumerable<String> AsEnumerable = FileArray as IEnumerable<String>;
                 // Encoding.Unicode writes UTF-16 with a byte-order mark, so other readers of this
                 // file must accept that encoding.
-                File.WriteAllLines(IniFilePath, AsEnumerable, Encoding.Unicode);
+                File.WriteAllLines(IniFilePath, FileArray, Encoding.Unicode);
             }
             else
             {
                 //IniFile doesn't exist, so add the parameter with the proper info.
                 IniFileInfo.Add("[" + ParameterName + "]=" + ValueToWrite);
                 FileArray = IniFileInfo.ToArray();
-                IEnumerable<String> AsEnumerable = FileArray as IEnumerable<String>;
-                File.WriteAllLines(IniFilePath, AsEnumerable, Encoding.Unicode);
+                File.WriteAllLines(IniFilePath, FileArray, Encoding.Unicode);
             }
 
 

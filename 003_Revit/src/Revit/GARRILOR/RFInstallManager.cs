@@ -17,19 +17,19 @@ namespace Revit.GARRILOR
 
     {
         /// <summary>
-        /// The year also appears as a literal in the paths and file names below, so a new release
-        /// must change every occurrence.
+        /// The year also appears as a literal in the file names below, so a new release must change
+        /// every occurrence.
         /// </summary>
         private const string VersionYear = "2018";
-        string PerUserAddinFolder = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\Autodesk\\Revit\\Addins\\" + "2018" + "\\";
+        string PerUserAddinFolder = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\Autodesk\\Revit\\Addins\\" + VersionYear + "\\";
         /// <summary>
         /// Only this per-user bundle is written to, in both the install and the update branch.
         /// </summary>
-        string PerUserInstallFolder = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\Autodesk\\Revit\\Addins\\" + "2018" + "\\" + "ZenvarexToolsForRevit" + "2018" + ".bundle\\";
+        string PerUserInstallFolder = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\Autodesk\\Revit\\Addins\\" + VersionYear + "\\" + "ZenvarexToolsForRevit" + VersionYear + ".bundle\\";
         /// <summary>
         /// Checked only for its manifest; nothing is ever written under this per-machine folder.
         /// </summary>
-        string PerComputerInstallFolder = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "\\Autodesk\\ApplicationPlugins\\" + "ZenvarexToolsForRevit" + "2018" + ".bundle\\" + "Contents\\";
+        string PerComputerInstallFolder = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + "\\Autodesk\\ApplicationPlugins\\" + "ZenvarexToolsForRevit" + VersionYear + ".bundle\\" + "Contents\\";
         static string UserAppDataPath = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData);
         static string AppDataPath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
         static string MyDocsPath = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments);
@@ -73,9 +73,7 @@ namespace Revit.GARRILOR
         /// <param name="application"> UIApplication class instance.</param>
         private void LoadRFTools(UIControlledApplication application)
         {
-            string InstallFolder;
-
-            InstallFolder = PerUserInstallFolder;
+            string InstallFolder = PerUserInstallFolder;
 
             // These version numbers must match the file versions of the embedded libraries, or the
             // update check below keeps rewriting them.
@@ -95,9 +93,7 @@ namespace Revit.GARRILOR
                     // it.
                     Directory.CreateDirectory(DownloadPath);
                     string IniLocation = DownloadPath + "Updates" +  VersionYear + ".ini";
-                    string LocalDLLName = "";
-
-                    LocalDLLName = InstallFolder + "Contents\\" + "2018Ribbon.dll";
+                    string LocalDLLName = InstallFolder + "Contents\\" + "2018Ribbon.dll";
                     // Only libraries already on disk are updated; a missing one is not restored
                     // here.
                     if (File.Exists(LocalDLLName))
@@ -227,17 +223,15 @@ namespace Revit.GARRILOR
                     Resources.resized_5a683c65_cade_40b7_b128_a94a48d22d7d_.Save(InstallFolder + "Contents\\" + "Help\\" + "Resources\\resized_5a683c65-cade-40b7-b128-a94a48d22d7d_" + ".png");
                     File.WriteAllBytes(InstallFolder + "Contents\\" + "Help\\" + "Resources\\RFT.ico", Resources.RFTico);
                     Resources.ZenvaRexLogo_256.Save(InstallFolder + "Contents\\" + "Help\\" + "Resources\\ZenvaRexLogo 256" + ".png");
-                    string DesktopPath = null;
                     // Personal resolves to the same folder as MyDocuments, so this settings file
                     // sits beside the updates folder.
-                    DesktopPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
-                    string UserDesktopPath = null;
-                    UserDesktopPath = DesktopPath + "\\RFTools Files\\";
+                    string DocumentsPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
+                    string RFToolsFilesPath = DocumentsPath + "\\RFTools Files\\";
                
-                    Directory.CreateDirectory(UserDesktopPath);
+                    Directory.CreateDirectory(RFToolsFilesPath);
                     // Marks that this installer created the setup. The value is written as the
                     // text "True".
-                    FileRoutines.WriteorCreateValueAndIni(UserDesktopPath + "RFSettings.ini", "CreatedByInstallManager2018", "True");
+                    FileRoutines.WriteorCreateValueAndIni(RFToolsFilesPath + "RFSettings.ini", "CreatedByInstallManager2018", "True");
                 }
 
 
