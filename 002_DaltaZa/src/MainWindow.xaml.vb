@@ -105,13 +105,13 @@ Partial Public Class MainWindow
 
     End Sub
 
-    Private Sub _Downloader_FileDownloadSizeObtained(ByVal iFileSize As Long) Handles MyFileDownload.FileDownloadSizeObtained
+    Private Sub MyFileDownload_FileDownloadSizeObtained(ByVal iFileSize As Long) Handles MyFileDownload.FileDownloadSizeObtained
         ProgMax = Convert.ToInt32(iFileSize)
         ProgCurrent = 0
 
         Me.Dispatcher.BeginInvoke(New UpdateUIDelegate(AddressOf UpdateUI))
     End Sub
-    Private Sub _Downloader_FileDownloadComplete() Handles MyFileDownload.FileDownloadComplete
+    Private Sub MyFileDownload_FileDownloadComplete() Handles MyFileDownload.FileDownloadComplete
         ProgCurrent = 0
         LabelMessage = "Comparing Version Information"
         ProgressMessage = ""
@@ -119,20 +119,20 @@ Partial Public Class MainWindow
 
         Me.Dispatcher.BeginInvoke(New UpdateUIDelegate(AddressOf UpdateUI))
     End Sub
-    Private Sub _Downloader_FileDownloadFailed(ex As System.Exception) Handles MyFileDownload.FileDownloadFailed
+    Private Sub MyFileDownload_FileDownloadFailed(ex As System.Exception) Handles MyFileDownload.FileDownloadFailed
         If QuietInstall = False Then
             MsgBox("An error has occured during download: " + ex.Message)
         End If
 
     End Sub
-    Private Sub _Downloader_AmountDownloadedChanged(ByVal iNewProgress As Long) Handles MyFileDownload.AmountDownloadedChanged
+    Private Sub MyFileDownload_AmountDownloadedChanged(ByVal iNewProgress As Long) Handles MyFileDownload.AmountDownloadedChanged
         ProgressMessage = WebFileDownloader.FormatFileSize(iNewProgress) & " of " & _
                           WebFileDownloader.FormatFileSize(ProgMax) & " downloaded"
         ProgCurrent = Convert.ToInt32(iNewProgress)
 
         Me.Dispatcher.BeginInvoke(New UpdateUIDelegate(AddressOf UpdateUI))
     End Sub
-    Private Sub _Downloader_FileDownloadStopped() Handles MyFileDownload.FileDownloadStopped
+    Private Sub MyFileDownload_FileDownloadStopped() Handles MyFileDownload.FileDownloadStopped
         UpdateCancelled = True
         CancelDisable = True
         LabelMessage = "Update Cancelled"
@@ -149,15 +149,12 @@ Partial Public Class MainWindow
         ProgMax = 100
         ProgressMessage = "Waiting..."
 
-        Dim UserAppDataPath As String = System.Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
+        Dim MyDocsPath As String = System.Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
 
-        Dim UpdateFolder As String
-
-        UpdateFolder = UserAppDataPath & "\RFTools Files\Updates\"
+        Dim UpdateFolder As String = MyDocsPath & "\RFTools Files\Updates\"
 
         My.Computer.FileSystem.CreateDirectory(UpdateFolder)
-        Dim WebUpdateCurrentVersionPath As String
-        WebUpdateCurrentVersionPath = UpdateFolder & "Updates" & VersionYear & ".ini"
+        Dim WebUpdateCurrentVersionPath As String = UpdateFolder & "Updates" & VersionYear & ".ini"
 
         If File.Exists(WebUpdateCurrentVersionPath) Then
             CurrentVersion_ParameterXfmr = GetValueFromUpdateIni(VersionYear & "ParameterXfmr", WebUpdateCurrentVersionPath)
@@ -260,7 +257,7 @@ TestUpdates:
 
             If UseUpdateFolder = False Then
 
-                If File.Exists(UserAppDataPath & "\RFTools Files\Updates\2018UpdatedLibraries\2018Bridge.dll") Or _
+                If File.Exists(MyDocsPath & "\RFTools Files\Updates\2018UpdatedLibraries\2018Bridge.dll") Or _
                 File.Exists("C:\RFTools\2018UpdatedLibraries\2018Bridge.dll") Then
 
                     UseUpdateFolder = True
@@ -350,7 +347,7 @@ TestUpdates:
                 My.Computer.FileSystem.CreateDirectory(InstallFolder)
 
                 If UseUpdateFolder = True Then
-                    My.Computer.FileSystem.CreateDirectory(UserAppDataPath & "\RFTools Files\Updates\2018UpdatedLibraries\")
+                    My.Computer.FileSystem.CreateDirectory(MyDocsPath & "\RFTools Files\Updates\2018UpdatedLibraries\")
                 End If
             Catch ex As Exception
             End Try
@@ -360,22 +357,22 @@ TestUpdates:
 TryAgain:
                 LabelMessage = "Updating File " & ciTotal & " of " & UpdatesToPerform.Length
                 Me.Dispatcher.BeginInvoke(New UpdateUIDelegate(AddressOf UpdateUI))
-                Dim NewInstallFolder As String = InstallFolder & sFile
+                Dim NewInstallPath As String = InstallFolder & sFile
 
-                Dim UpdatedLibraryPath As String = UserAppDataPath & "\RFTools Files\Updates\2018UpdatedLibraries\" & sFile
+                Dim UpdatedLibraryPath As String = MyDocsPath & "\RFTools Files\Updates\2018UpdatedLibraries\" & sFile
                 If (UseUpdateFolder Or File.Exists(UpdatedLibraryPath)) AndAlso Not sFile.Contains("2018Ribbon") Then
-                    NewInstallFolder = UserAppDataPath & "\RFTools Files\Updates\2018UpdatedLibraries\" & sFile
+                    NewInstallPath = MyDocsPath & "\RFTools Files\Updates\2018UpdatedLibraries\" & sFile
                 End If
 
                 Dim AccessError As Boolean = False 'Only assign when error (catchs minor error)
 
-                If File.Exists(NewInstallFolder) = True Or UseUpdateFolder = True Then
+                If File.Exists(NewInstallPath) = True Or UseUpdateFolder = True Then
 
                     'Check if install file write-able
                     Try
                         Dim fnum As Int16
                         fnum = FreeFile()
-                        FileOpen(fnum, NewInstallFolder, OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
+                        FileOpen(fnum, NewInstallPath, OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
                         FileClose(fnum)
 
                     Catch ex As Exception
@@ -400,7 +397,7 @@ TryAgain:
                 End If
 
                 Try
-                    File.Copy(UpdateFolder & sFile, NewInstallFolder, True)
+                    File.Copy(UpdateFolder & sFile, NewInstallPath, True)
                     'Update INI file to latest version if successfully installed, so that ribbon interface will be successfully updated next time:
                     If sFile.Contains(VersionYear & "ParameterXfmr") Then
                         WriteValueToIni(WebUpdateCurrentVersionPath, VersionYear & "ParameterXfmr", WebVersion_ParameterXfmr)
@@ -496,7 +493,7 @@ AllDone:
     Private Sub UpdateUI()
         ProgBar.Value = ProgCurrent
         ProgBar.Maximum = ProgMax
-        Label1.Content = LabelMessage
+        StatusLabel.Content = LabelMessage
         lblProgress.Content = ProgressMessage
         CancelButton.IsEnabled = Not (CancelDisable)
         ForceUpdateButton.IsEnabled = ShowForceUpdate
@@ -518,7 +515,7 @@ AllDone:
         Handles BackgroundWorker.RunWorkerCompleted
     End Sub
 
-    Private Sub CancelButton_Click_1(sender As Object, e As RoutedEventArgs) Handles CancelButton.Click
+    Private Sub CancelButton_Click(sender As Object, e As RoutedEventArgs) Handles CancelButton.Click
         If MyFileDownload IsNot Nothing Then
             MyFileDownload.StopDownload()
         End If
@@ -539,8 +536,7 @@ AllDone:
     End Sub
 
     Private Sub ProxyLabel_MouseDown(sender As Object, e As Input.MouseButtonEventArgs) Handles ProxyLabel.MouseDown
-        Dim td As ProxySettings
-        td = New ProxySettings
-        td.ShowDialog()
+        Dim ProxyDialog As New ProxySettings
+        ProxyDialog.ShowDialog()
     End Sub
 End Class
