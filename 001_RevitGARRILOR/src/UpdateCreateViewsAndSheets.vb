@@ -24,7 +24,7 @@ Public Class UpdateCreateViewsAndSheets
         Dim thePath As String
         Dim CR As New CommonRoutines
         Classname = "Revit.GARRILOR.CreateViewsAndSheets"
-        AddinPath = GetType(UpdateOtherTool2).Assembly.Location.Replace("2018Bridge.dll", "2018AddIns.dll")
+        AddinPath = GetType(UpdateCreateViewsAndSheets).Assembly.Location.Replace("2018Bridge.dll", "2018AddIns.dll")
         thePath = CR.GetNetworkPathForDll("2018AddIns.dll")
         GetFileUpdates(AddinPath, thePath)
         ClassFile = Assembly.LoadFrom(AddinPath)

@@ -25,7 +25,7 @@ Public Class UpdateElecFixtureCktTagger
 
         Dim fullClassName As String = "Revit.GARRILOR.ElecFixtureCktTagger"
 
-        Dim UpdaterPath As String = GetType(UpdateOtherTool2).Assembly.Location.Replace("2018Bridge.dll", "2018AddIns.dll")
+        Dim UpdaterPath As String = GetType(UpdateElecFixtureCktTagger).Assembly.Location.Replace("2018Bridge.dll", "2018AddIns.dll")
 
 
         Dim SourcePath As String
@@ -179,15 +179,15 @@ Public Class UpdateAHUWizard
 
         Dim UpdaterPath As String = GetType(UpdateAHUWizard).Assembly.Location.Replace("2018Bridge.dll", "2018AddIns.dll")
         Dim UpdaterCreatorPath As String = GetType(UpdateAHUWizard).Assembly.Location.Replace("2018Bridge.dll", "2018AHUCreator.dll")
-        Dim UpdaterParameterModifierPath As String = GetType(Updateparametermodifier).Assembly.Location.Replace("2018Bridge.dll", "2018FormGraph.dll")
+        Dim UpdaterFormGraphPath As String = GetType(UpdateAHUWizard).Assembly.Location.Replace("2018Bridge.dll", "2018FormGraph.dll")
 
         Dim SourcePath As String
         Dim SourceCreatorPath As String
-        Dim SourceParameterModifierPath As String
+        Dim SourceFormGraphPath As String
         Dim NetInfo As New CommonRoutines
         SourcePath = NetInfo.GetNetworkPathForDll("2018AddIns.dll")
         SourceCreatorPath = NetInfo.GetNetworkPathForDll("2018AHUCreator.dll")
-        SourceParameterModifierPath = NetInfo.GetNetworkPathForDll("2018FormGraph.dll")
+        SourceFormGraphPath = NetInfo.GetNetworkPathForDll("2018FormGraph.dll")
 
         If Dir(UpdaterPath) = "" Then
             MsgBox("Error loading.  Please Verify that the addin has been installed correctly.")
@@ -196,7 +196,7 @@ Public Class UpdateAHUWizard
 
             FileRoutines.GetFileUpdates(UpdaterPath, SourcePath)
             FileRoutines.GetFileUpdates(UpdaterCreatorPath, SourceCreatorPath)
-            FileRoutines.GetFileUpdates(UpdaterParameterModifierPath, SourceParameterModifierPath)
+            FileRoutines.GetFileUpdates(UpdaterFormGraphPath, SourceFormGraphPath)
 
             Dim assembly As Assembly = Reflection.Assembly.LoadFrom(UpdaterPath)
             Dim ClassObject As Object = assembly.CreateInstance(fullClassName)
